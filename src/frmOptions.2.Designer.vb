@@ -1,0 +1,53 @@
+Partial Class frmOptions
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents txtPassword2New2 As System.Windows.Forms.TextBox
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents btnSetNewPassword2 As System.Windows.Forms.Button
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents nudScanTime As DevExpress.XtraEditors.SpinEdit
+    Friend WithEvents tabZebra As System.Windows.Forms.TabPage
+    Friend WithEvents btnZebra As System.Windows.Forms.Button
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents cmsMenu As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents WhiteWoodToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSep1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents StainedToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents FinishedToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents GlazedToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents InsertPanelToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tabTagData As System.Windows.Forms.TabPage
+    Friend WithEvents txtMfrCode As System.Windows.Forms.TextBox
+    Friend WithEvents txtStationId As System.Windows.Forms.TextBox
+    Friend WithEvents txtPlantCode As System.Windows.Forms.TextBox
+    Friend WithEvents lblStationId As System.Windows.Forms.Label
+    Friend WithEvents lblPlantCode As System.Windows.Forms.Label
+    Friend WithEvents lblMfrCode As System.Windows.Forms.Label
+    Friend WithEvents cboFilterValue As System.Windows.Forms.ComboBox
+    Friend WithEvents lblFilterValue As System.Windows.Forms.Label
+    Friend WithEvents btnSecurity As System.Windows.Forms.Button
+    Friend WithEvents btnTagData As System.Windows.Forms.Button
+    Friend WithEvents btnShifts As System.Windows.Forms.Button
+    Friend WithEvents tabShifts As System.Windows.Forms.TabPage
+    Friend WithEvents lblShift1StartTime As System.Windows.Forms.Label
+    Friend WithEvents dtpShift1StartTime As System.Windows.Forms.DateTimePicker
+    Friend WithEvents lblShift2StartTime As System.Windows.Forms.Label
+    Friend WithEvents dtpShift2StartTime As System.Windows.Forms.DateTimePicker
+    Friend WithEvents lblShift3StartTime As System.Windows.Forms.Label
+    Friend WithEvents dtpShift3StartTime As System.Windows.Forms.DateTimePicker
+    Friend WithEvents cbUMILabels As System.Windows.Forms.CheckBox
+    Friend WithEvents txtFileLocation As System.Windows.Forms.TextBox
+    Friend WithEvents btnOFD As System.Windows.Forms.Button
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents ofdItemNumbers As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents txtZebraPrinterIPAddress As System.Windows.Forms.TextBox
+    Friend WithEvents lblRG900SerialNumber As System.Windows.Forms.Label
+    Friend WithEvents cboRG900SerialNumber As System.Windows.Forms.ComboBox
+    Friend WithEvents btnPrinterPing As System.Windows.Forms.Button
+    Friend WithEvents GroupControl1 As DevExpress.XtraEditors.GroupControl
+    Friend WithEvents RadioGroup1 As DevExpress.XtraEditors.RadioGroup
+End Class

@@ -1,0 +1,51 @@
+Partial Public Class frmOptions
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents lblOptionName As System.Windows.Forms.Label
+    Friend WithEvents lblSeparator As System.Windows.Forms.Label
+    Friend WithEvents btnOK As System.Windows.Forms.Button
+    Friend WithEvents btnCancel As System.Windows.Forms.Button
+    Friend WithEvents chkEnableEmailNotifications As System.Windows.Forms.CheckBox
+    Friend WithEvents lblSMTPServerName As System.Windows.Forms.Label
+    Friend WithEvents txtSMTPServerName As System.Windows.Forms.TextBox
+    Friend WithEvents lblFromAdrs As System.Windows.Forms.Label
+    Friend WithEvents txtFromAddress As System.Windows.Forms.TextBox
+    Friend WithEvents lblToAddress As System.Windows.Forms.Label
+    Friend WithEvents txtToAddress As System.Windows.Forms.TextBox
+    Friend WithEvents lblSubject As System.Windows.Forms.Label
+    Friend WithEvents txtSubject As System.Windows.Forms.TextBox
+    Friend WithEvents btnSendTestEmail As System.Windows.Forms.Button
+    Friend WithEvents lblSQLConnectionString As System.Windows.Forms.Label
+    Friend WithEvents txtSQLConnectionString As System.Windows.Forms.TextBox
+    Friend WithEvents btnSQLTest As System.Windows.Forms.Button
+    Friend WithEvents btnTestConnection As System.Windows.Forms.Button
+    Friend WithEvents lblRG900Info As System.Windows.Forms.Label
+    Friend WithEvents lblRG900Status As System.Windows.Forms.Label
+    Friend WithEvents lblNewPassword1 As System.Windows.Forms.Label
+    Friend WithEvents txtNewPassword1 As System.Windows.Forms.TextBox
+    Friend WithEvents lblNewPassword2 As System.Windows.Forms.Label
+    Friend WithEvents txtNewPassword2 As System.Windows.Forms.TextBox
+    Friend WithEvents btnSetNewPassword As System.Windows.Forms.Button
+    Friend WithEvents lblCurrentPassword As System.Windows.Forms.Label
+    Friend WithEvents txtCurrentPassword As System.Windows.Forms.TextBox
+    Friend WithEvents lblRG900Power As System.Windows.Forms.Label
+    Friend WithEvents txtRFIDPower As System.Windows.Forms.TextBox
+    Friend WithEvents lblRG900PowerUoM As System.Windows.Forms.Label
+    Friend WithEvents tbcPanels As System.Windows.Forms.TabControl
+    Friend WithEvents tabGeneral As System.Windows.Forms.TabPage
+    Friend WithEvents tabRG950 As System.Windows.Forms.TabPage
+    Friend WithEvents tabSecurity As System.Windows.Forms.TabPage
+    Friend WithEvents tabDatabase As System.Windows.Forms.TabPage
+    Friend WithEvents tabEmailNotification As System.Windows.Forms.TabPage
+    Friend WithEvents btnDownActivityTimeout As System.Windows.Forms.Button
+    Friend WithEvents btnUpActivityTimeout As System.Windows.Forms.Button
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents tlpMenu As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents btnRG950 As System.Windows.Forms.Button
+    Friend WithEvents btnGeneral As System.Windows.Forms.Button
+    Friend WithEvents btnDatabase As System.Windows.Forms.Button
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents txtPassword2Current As System.Windows.Forms.TextBox
+    Friend WithEvents txtPassword2New1 As System.Windows.Forms.TextBox
+End Class

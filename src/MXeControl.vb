@@ -1,13 +1,13 @@
-Imports NorthernApex
-Imports NorthernApex.FTDI
-Imports NorthernApex.RFID
-Imports NorthernApex.RFID.EPCglobal
-Imports NorthernApex.RFID.ThingMagic
-Imports NorthernApex.Threading
-Imports NorthernApex.Utility
+Imports RenleTro
+Imports RenleTro.FTDI
+Imports RenleTro.RFID
+Imports RenleTro.RFID.EPCglobal
+Imports RenleTro.RFID.ThingMagic
+Imports RenleTro.Threading
+Imports RenleTro.Utility
 
 Public Class MXeControl
-    Inherits NorthernApex.Threading.ThreadManager
+    Inherits RenleTro.Threading.ThreadManager
 
     Protected Const MIN_WAKEUP_INTERVAL_MS As Integer = 10000
     Protected Const MAX_WAKEUP_INTERVAL_MS As Integer = 60000
@@ -51,6 +51,22 @@ Public Class MXeControl
     Protected Const ThreadSleep As Integer = 250
 
     Protected BaudRateList As List(Of Integer)
+
+    ''' <summary>
+    ''' Creates the event queue, the events and the timeout timer that the thread uses.
+    ''' </summary>
+    Public Sub New()
+        mEventQueue = New BlockingQueue(Of CtrlEvent)(100)
+        mKillTagEvent = New System.Threading.ManualResetEvent(False)
+        mPollReaderEvent = New System.Threading.ManualResetEvent(False)
+        mReadTagStopped = New System.Threading.AutoResetEvent(False)
+        mKillTagStopped = New System.Threading.AutoResetEvent(False)
+        mProcessTimeOutTimer = New System.Threading.Timer(AddressOf TimeOutCallback, Nothing, System.Threading.Timeout.Infinite, System.Threading.Timeout.Infinite)
+        BaudRateList = New List(Of Integer) From {9600, 19200, 38400, 57600, 115200, 230400}
+        mWakeupInterval = DEFAULT_WAKEUP_INTERVAL_MS
+    End Sub
+
+    Public Property VelocityAlarmThreshold As Integer
 
     Public Class CtrlEvent
         Public EventId As CtrlEventId
@@ -630,7 +646,7 @@ Public Class MXeControl
         If Not String.IsNullOrEmpty(DeviceSerialNumber) Then
             ' The FTDI connection is tried only when the device with this serial number is
             ' reported available. Otherwise the attempt fails without opening anything.
-            If NorthernApex.CabineTRACK.AWC.MercuryCommExtensions.IsAvailable(DeviceSerialNumber) Then
+            If RenleTro.CabineTRACK.AWC.MercuryCommExtensions.IsAvailable(DeviceSerialNumber) Then
                 For Each Baud As Integer In BaudRateList
                     ' Each baud rate gets a new connection object.
                     Dim Connection As FTDIUSBConnection = New FTDIUSBConnection(DeviceSerialNumber, Baud, FTDI.FTDI.Data_Bits.FT_BITS_8, FTDI.FTDI.Parity.FT_PARITY_NONE, FTDI.FTDI.Stop_Bits.FT_STOP_BITS_1)

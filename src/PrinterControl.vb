@@ -278,7 +278,7 @@ Public Class PrinterControl
             Catch ex As Exception
                 ' The loop keeps running after an exception. Only the end signal stops it.
                 Me.SetState(CtrlState.Faulted)
-                logApp(LogLevel.Error, "Fault occurred in Printer Control Thread. [{0}]", ex.Message)
+                WriteToLog(LogLevel.Error, "Fault occurred in Printer Control Thread. [{0}]", ex.Message)
             End Try
 
         Loop Until bEndThread
@@ -347,7 +347,7 @@ Public Class PrinterControl
 
         If Not ControlIsOpen Then
             Me.SetState(PrinterControl.CtrlState.Faulted)
-            logApp(LogLevel.Error, "Printer Control Startup Serve remote socket error.")
+            WriteToLog(LogLevel.Error, "Printer Control Startup Serve remote socket error.")
             Return
         End If
 
@@ -372,27 +372,27 @@ Public Class PrinterControl
         ' open port is closed before reopening.
         If mPrinter Is Nothing Then
             mPrinter = New ZebraComm
-            mPrinter.AddConnectionStatusChangedHandler(AddressOf Me.PrinterConnectionStatusChanged)
+            AddHandler mPrinter.ConnectionStatusChanged, AddressOf Me.PrinterConnectionStatusChanged
         Else
-            mPrinter.ClosePort()
+            mPrinter.Disconnect()
         End If
 
         ' 9100 is the standard raw TCP printing port.
-        Return mPrinter.OpenTCP(IPAddress, 9100)
+        Return mPrinter.ConnectEthernet(IPAddress, 9100)
 
     End Function
 
     Private Function OpenPrinterControl(ByVal PortName As String, ByVal BaudRate As Integer) As Boolean
         If mPrinter Is Nothing Then
             mPrinter = New ZebraComm
-            mPrinter.AddConnectionStatusChangedHandler(AddressOf Me.PrinterConnectionStatusChanged)
+            AddHandler mPrinter.ConnectionStatusChanged, AddressOf Me.PrinterConnectionStatusChanged
         Else
-            mPrinter.ClosePort()
+            mPrinter.Disconnect()
         End If
 
         ' Serial settings are fixed at even parity, 7 data bits and one stop bit, whatever
         ' SetCommPort was given.
-        Return mPrinter.OpenComm(PortName, BaudRate, System.IO.Ports.Parity.Even, 7, System.IO.Ports.StopBits.One)
+        Return mPrinter.ConnectSerial(PortName, BaudRate, System.IO.Ports.Parity.Even, 7, System.IO.Ports.StopBits.One)
     End Function
 
     Private Sub ClosePrinterControl()
@@ -403,8 +403,8 @@ Public Class PrinterControl
 
         'clean up after ourself
         If Me.mPrinter IsNot Nothing Then
-            Me.mPrinter.RemoveConnectionStatusChangedHandler(AddressOf PrinterConnectionStatusChanged)
-            If Me.mPrinter.IsConnected Then Me.mPrinter.ClosePort()
+            RemoveHandler Me.mPrinter.ConnectionStatusChanged, AddressOf PrinterConnectionStatusChanged
+            If Me.mPrinter.IsConnected Then Me.mPrinter.Disconnect()
         End If
 
     End Sub
@@ -424,7 +424,7 @@ Public Class PrinterControl
 
             If bSuccess Then bSuccess = Me.mPrinter.InitializeLabel(PrinterHead)
         Catch e As Exception
-            logApp(LogLevel.Error, "Fault occurred in Printer Initialization routine. [{0}]", e.Message)
+            WriteToLog(LogLevel.Error, "Fault occurred in Printer Initialization routine. [{0}]", e.Message)
             bSuccess = CBool(False)
         End Try
 
@@ -459,7 +459,7 @@ Public Class PrinterControl
             Me.ClosePrinterControl()
         End If
 
-        logApp(LogLevel.Informational, "RTF Label Printer {0} contorl {1}.", mIPAddress, If(NewState, "opened", "closed"))
+        WriteToLog(LogLevel.Informational, "RTF Label Printer {0} contorl {1}.", mIPAddress, If(NewState, "opened", "closed"))
     End Sub
 
     Private Sub PrinterConnectionStatusChanged(ByVal sender As ZebraComm, ByVal bStatus As Boolean)

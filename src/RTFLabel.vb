@@ -38,7 +38,7 @@ Public Class RTFLabel
             ' ZPL treats ^ and ~ as command prefixes, so each value has them replaced with
             ' spaces to stop field data from starting printer commands. The part number fills
             ' {1} twice, as barcode and as text.
-            Return String.Format(LabelFormat, TagID.Replace("^"c, " "c).Replace("~"c, " "c), LblInfo.ELDENIAPartNumber.Replace("^"c, " "c).Replace("~"c, " "c), LblInfo.Width.Replace("^"c, " "c).Replace("~"c, " "c), LblInfo.Lane.Replace("^"c, " "c).Replace("~"c, " "c), LblInfo.SONumber.Replace("^"c, " "c).Replace("~"c, " "c), LblInfo.CALVENEXNumber.Replace("^"c, " "c).Replace("~"c, " "c), LblInfo.GetPartDescriptionString.Replace("^"c, " "c).Replace("~"c, " "c))
+            Return String.Format(LabelFormat, TagID.Replace("^"c, " "c).Replace("~"c, " "c), LblInfo.RSIPartNumber.Replace("^"c, " "c).Replace("~"c, " "c), LblInfo.FormattedWidth().Replace("^"c, " "c).Replace("~"c, " "c), LblInfo.FormattedLength().Replace("^"c, " "c).Replace("~"c, " "c), LblInfo.SONumber.Replace("^"c, " "c).Replace("~"c, " "c), LblInfo.CALVENEXNumber.Replace("^"c, " "c).Replace("~"c, " "c), LblInfo.FormattedPickDate().Replace("^"c, " "c).Replace("~"c, " "c))
         Catch ex As Exception
             Dim LogWriter As IO.StreamWriter = IO.File.AppendText(IO.Path.Combine(ELDENIA.AppDir, "Log.txt"))
             LogWriter.WriteLine(String.Format("{0}: Building Label Format String For Printing: {1}", Now.ToString(), ex.StackTrace))

@@ -81,4 +81,11 @@ Public Module Security
         Return BytesToString(_HashBytes)
     End Function
 
+    ''' <summary>
+    ''' Each byte as two upper-case hex digits.
+    ''' </summary>
+    Private Function BytesToString(ByVal Bytes As Byte()) As String
+        Return BitConverter.ToString(Bytes).Replace("-", "")
+    End Function
+
 End Module

@@ -48,6 +48,12 @@ Public Class ShiftManager
     End Get
   End Property
 
+  Public ReadOnly Property NextStartShiftDateTime As Date
+    Get
+      Return mNextStartShiftDateTime
+    End Get
+  End Property
+
   Public ReadOnly Property CurrentShiftNum As Integer
     Get
       Return mCurrentShiftNum

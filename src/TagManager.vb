@@ -101,7 +101,7 @@ Public Class TagManager
 		CurSerialNumber = mLastSerialNumber
 
 		If IsPastCurrentShift(curDateTime, CurStartShiftDateTime) Then
-			mShiftMgr.CurrentShift(curDateTime, CurStartShiftDateTime, CurShiftNum)
+			mShiftMgr.GetCurrentStartShiftDateTimeAndShift(curDateTime, CurStartShiftDateTime, CurShiftNum)
 			' Reset to 0 so the increment below gives the first tag of a new shift serial 1.
 			CurSerialNumber = 0
 		End If
@@ -121,10 +121,10 @@ Public Class TagManager
 	''' </summary>
 	Protected Function IsPastCurrentShift(CheckDateTime As Date, CurStartShiftDateTime As Date) As Boolean
 		Dim startOfShift As Date
-		mShiftMgr.CurrentShift(CheckDateTime, startOfShift)
+		mShiftMgr.GetCurrentStartShiftDateTimeAndShift(CheckDateTime, startOfShift, 0)
 		If startOfShift < CurStartShiftDateTime Then
 			Dim shiftHrs As Date = Date.MinValue
-			mShiftMgr.CurrentShift(CheckDateTime, shiftHrs)
+			mShiftMgr.GetCurrentStartShiftDateTimeAndShift(CheckDateTime, shiftHrs, 0)
 			Throw New ArgumentOutOfRangeException(String.Format("Calculated shift start ( {0} ) is less than last start of shift ( {1} ). Shift hours may have been adjusted so that one or more shifts overlap. Current shift hours is: {2}", startOfShift, CurStartShiftDateTime, shiftHrs))
 		End If
 		Return (startOfShift > CurStartShiftDateTime)

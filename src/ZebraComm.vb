@@ -254,7 +254,7 @@ Public Class ZebraComm
     ' Returns whether a host status was received; the status text is passed back as a parameter
     Public Function GetHostStatus(ByRef HostStatus As String) As Boolean
         HostStatus = Nothing
-        If Not IsConnected Then Return False
+        If _Connector Is Nothing OrElse Not _Connector.IsOpen Then Return False
         ' Frames left over from earlier traffic are cleared so they are not taken as the reply to
         ' this command.
         CellHostId.Clear()
@@ -288,6 +288,40 @@ Public Class ZebraComm
     End Function
 
 
+    ''' <summary>
+    ''' Sends a host command and passes back its first reply frame; False when none came.
+    ''' </summary>
+    Public Function SendCommand(ByVal Command As String, ByRef Reply As String) As Boolean
+        CellHostId.Clear()
+        Reply = Nothing
+        If SendData(Command) Then Reply = GetReply()
+        Return Reply IsNot Nothing
+    End Function
+
+    Private _labelFormat As String
+
+    ''' <summary>
+    ''' Keeps the label format that SendLabel sends; False while not connected.
+    ''' </summary>
+    Public Function InitializeLabel(ByVal LabelFormat As String) As Boolean
+        _labelFormat = LabelFormat
+        Return IsConnected
+    End Function
+
+    ''' <summary>
+    ''' Sends the kept label format Count times and returns the printer's reply to the last one
+    ''' (the RFID data log that ^HL asks for), or Nothing when none came.
+    ''' </summary>
+    Public Function SendLabel(ByVal Count As Integer) As String
+        Dim reply As String = Nothing
+        For i As Integer = 1 To Count
+            CellHostId.Clear()
+            If Not SendData(_labelFormat) Then Return Nothing
+            reply = GetReply(10000)
+        Next
+        Return reply
+    End Function
+
     Public Function SendData(ByVal data As String) As Boolean
         Return NetworkPort.SendData(_Connector, data)
     End Function
@@ -298,7 +332,7 @@ Public Class ZebraComm
     ''' </summary>
     Public Function GetReply(Optional ByVal millisecondsTimeout As Integer = 2000) As String
         Dim are As New AutoResetEvent(False)
-        Dim Timer As New Threading.Timer(New TimerCallback(AddressOf NotifyAreTimeout), are, millisecondsTimeout, Timeout.Infinite)
+        Dim Timer As New System.Threading.Timer(New TimerCallback(AddressOf NotifyAreTimeout), are, millisecondsTimeout, Timeout.Infinite)
         While CellHostId.Count = 0
             If are.WaitOne(1, False) Then
                 Timer.Dispose()

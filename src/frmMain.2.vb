@@ -27,9 +27,9 @@ Partial Public Class frmMain
     ' Any other StartupMode leaves the designer's default tab selected.
     Select Case App.Configuration.StartupMode
       Case 0
-        tabMain.SelectedTab = tabPrinting
+        XtraTabControl1.SelectedTab = tbpPrintLabels
       Case 1
-        tabMain.SelectedTab = tabValidation
+        XtraTabControl1.SelectedTab = tbpValidationScan
     End Select
 
     RefreshStatus()
@@ -43,17 +43,17 @@ Partial Public Class frmMain
     ' Handlers are attached before Start so events raised as soon as the printer starts are
     ' received.
     AddHandler _printerControl.ConnectionStatusChanged, AddressOf OnConnectionStatusChanged
-    AddHandler _printerControl.LabelPrintedEvent, AddressOf OnLabelPrinted
+    AddHandler _printerControl.LabelPrinted, AddressOf OnLabelPrinted
     AddHandler _printerControl.PrintQueueEmpty, AddressOf OnPrinterNotImplemented
-    AddHandler _printerControl.StatusChangeEvent, AddressOf OnPrinterStateChanged
+    AddHandler _printerControl.StatusChange, AddressOf OnPrinterStateChanged
     _printerControl.Start()
 
     dgvLabels.ColumnHeadersHeight = 30
     dgvLabels.RowTemplate.Height = 30
 
-    lblStatus.Text = "Ready"
+    tslStatus.Text = "Ready"
 
-    Shifts = New ShiftManager(App.Configuration.ShiftProtocol, App.Configuration.ShiftPath, App.Configuration.ShiftCacheExpiration)
+    Shifts = New ShiftManager(App.Configuration.Shift1Start, App.Configuration.Shift2Start, App.Configuration.Shift3Start)
 
     AddHandler Shifts.OnShiftChange, AddressOf OnShiftChanged
     ' TagManager takes the ShiftManager, so Shifts must be built first.
@@ -63,7 +63,7 @@ Partial Public Class frmMain
 
     _formValidator = New FormValidator()
     AddHandler _formValidator.ControlValidated, AddressOf ItemControlValidated
-    _formValidator.AddControl(txtRSIItemNum, Nothing, AddressOf ValidateRSIItemNum, True)
+    _formValidator.AddControl(txtPrintRSIItemNumber, Nothing, AddressOf ValidateRSIItemNum, True)
     ' The label text must be one or more digits. An empty value does not match.
     _formValidator.AddControl(txtLabelText, Nothing, "^\d+$", True)
     _formValidator.AddControl(nudPrintingCopies, 1, 100, 1, True, True)
@@ -80,16 +80,16 @@ Partial Public Class frmMain
     AddHandler ReaderControl.ReaderInformationChange, AddressOf OnReaderInformationChanged
     AddHandler ReaderControl.StatusChange, AddressOf OnControlStateChanged
     AddHandler ReaderControl.RFIDTagsRead, AddressOf OnRfidTagsRead
-    ReaderControl.Port = App.Configuration.RFIDReaderPort
-    ReaderControl.ActiveAntennas = RenleTro.RFID.ThingMagic.Antennas.Antenna1
-    ReaderControl.ReadPower = App.Configuration.RFIDReadPower
+    ReaderControl.ComPort = App.Configuration.RFIDReaderPort
+    ReaderControl.Antenna = RenleTro.RFID.ThingMagic.Antennas.Antenna1
+    ReaderControl.TxPower = App.Configuration.RFIDReadPower
     ReaderControl.Start()
 
     _mainFormValidator = New FormValidator()
     AddHandler _mainFormValidator.ControlValidated, AddressOf ResultsControlValidated
-    _mainFormValidator.AddControl(txtValidationItemNum, Nothing, AddressOf ValidateValidationItemNum, Settings.ValidationDisplayImmediate)
+    _mainFormValidator.AddControl(txtValidateItemNumber, Nothing, AddressOf ValidateValidationItemNum, Settings.ValidationDisplayImmediate)
 
-    txtScanInput.Select()
+    txtPrintRSIItemNumber.Select()
 
     _runMode = RunModes.None
   End Sub
@@ -132,8 +132,8 @@ Partial Public Class frmMain
 
   Private Sub OnBarcodeRead(ByVal sender As scanner, ByVal e As BarcodeScanData)
     ' BeginInvoke queues this same handler on the UI thread without blocking the scanner's
-    ' thread, and ProcessBarcode runs there.
-    If InvokeRequired Then BeginInvoke(New BarcodeEngine.BarcodeReadDelegate(AddressOf OnBarcodeRead), sender, e) Else ProcessBarcode(e)
+    ' thread, and HandleBarcodeRead runs there.
+    If InvokeRequired Then BeginInvoke(New BarcodeEngine.BarcodeReadDelegate(AddressOf OnBarcodeRead), sender, e) Else HandleBarcodeRead(e)
   End Sub
 
   Private Sub OnScannerConnectionChanged(ByVal sender As scanner, ByVal Connected As Boolean)

@@ -40,8 +40,8 @@ Partial Public Class frmMain
 
                     Select Case _runMode
                         Case RunModes.TAG
-                            txtRSIItemNumber.Text = strBarcodeText.Substring(0, nRSIItemNum)
-                            txtCALVENEXItemNumber.Text = strBarcodeText.Substring(nQuantity + 1)
+                            txtPrintRSIItemNumber.Text = strBarcodeText.Substring(0, nRSIItemNum)
+                            txtPrintSONumber.Text = strBarcodeText.Substring(nQuantity + 1)
                         Case RunModes.ASSISTED
                             ' Assisted mode takes only the part before the first dash and
                             ' ignores the rest.
@@ -52,7 +52,7 @@ Partial Public Class frmMain
                 Select Case _runMode
                     Case RunModes.TAG
                         'Tag RSI item number
-                        txtRSIItemNumber.Text = strBarcodeText
+                        txtPrintRSIItemNumber.Text = strBarcodeText
                     Case RunModes.ASSISTED
                         cboRSINumber.Text = strBarcodeText
                 End Select
@@ -65,7 +65,7 @@ Partial Public Class frmMain
             If strBarcodeText.StartsWith(My.Resources.Log_RSIItemPrefix) Then
                 Select Case _runMode
                     Case RunModes.TAG
-                        txtRSIItemNumber.Text = strBarcodeText
+                        txtPrintRSIItemNumber.Text = strBarcodeText
                     Case RunModes.ASSISTED
                         cboRSINumber.Text = strBarcodeText
                 End Select
@@ -76,14 +76,14 @@ Partial Public Class frmMain
             If strBarcodeText.StartsWith(My.Resources.Log_QuantityPrefix) Then
                 Select Case _runMode
                     Case RunModes.TAG
-                        txtQuantity.Text = strBarcodeText
+                        txtPrintQty.Text = strBarcodeText
                 End Select
             ElseIf strBarcodeText.StartsWith(My.Resources.Log_CALVENEXNumberPrefix) Then
                 ' The scanned CALVENEX number replaces the field only while the field still
                 ' equals the expected number. Any other state is logged and reported as a tag
                 ' mismatch.
-                If lblExpectedCALVENEXItemNumber.Text = txtCALVENEXItemNumber.Text Then
-                    txtCALVENEXItemNumber.Text = strBarcodeText
+                If lblExpectedCALVENEXItemNumber.Text = txtPrintSONumber.Text Then
+                    txtPrintSONumber.Text = strBarcodeText
                 Else
                     Logger.Log(Logger.LogLevel.Error, My.Resources.Log_TagMismatch, New Object() {Barcode.ToString(), Barcode.BarcodeDataType, lblExpectedCALVENEXItemNumber.Text})
                     MessageBox.Show(String.Format(My.Resources.Error_TagMismatch, strBarcodeText), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, 0)
@@ -107,8 +107,8 @@ Partial Public Class frmMain
 
     Protected Function ValidateRSIItemNum(Ctrl As Control) As Boolean
         'Clear out our key fields
-        lblCALVENEXItemNumber.Text = Nothing
-        lblItemDescription.Text = Nothing
+        lblPrintAWCItemNumber.Text = Nothing
+        lblPrintItemDescription.Text = Nothing
 
         ' The labels were cleared above, so any False result leaves them blank.
         If String.IsNullOrWhiteSpace(Ctrl.Text) Then
@@ -122,9 +122,9 @@ Partial Public Class frmMain
                 ' The function returns True only when the text has the RSI prefix and the item
                 ' is found. Only on success is the foil type reset to 0.
                 If TryGetItem(strRSIItemNum, sirRSIItem) Then
-                    lblCALVENEXItemNumber.Text = sirRSIItem.CALVENEXItemNumber
-                    lblItemDescription.Text = sirRSIItem.Description
-                    _tagManager.FoilType = 0
+                    lblPrintAWCItemNumber.Text = sirRSIItem.CALVENEXItemNumber
+                    lblPrintItemDescription.Text = sirRSIItem.Description
+                    _tagManager.ProcessCode = 0
                     Return True
                 Else
                     Return False
@@ -144,7 +144,7 @@ Partial Public Class frmMain
         Get
             ' With no printer control the printer counts as not ready.
             If _printerControl Is Nothing Then Return False
-            Return _printerControl.IsOpen
+            Return _printerControl.IsConnected
         End Get
     End Property
 
@@ -185,29 +185,29 @@ Partial Public Class frmMain
 
         'Get info on the item to print
         Dim sirRSIItem As ItemRecord = Nothing
-        Dim bFound As Boolean = TryGetItem(txtRSIItemNumber.Text, sirRSIItem)
+        Dim bFound As Boolean = TryGetItem(txtPrintRSIItemNumber.Text, sirRSIItem)
         ' When the item is not found, no new run is created and any earlier run stays in
         ' place.
         If Not bFound Then Exit Sub
 
         ' CInt throws when the quantity text is not numeric. Fractional width and length are
         ' rounded half to even, so 2.5 becomes 2.
-        _printRun = New PrintRun(sirRSIItem.RSIItemNumber, txtCALVENEXItemNumber.Text, CInt(sirRSIItem.Width), CInt(sirRSIItem.Length), sirRSIItem.CALVENEXItemNumber, CInt(txtQuantity.Text))
+        _printRun = New PrintRun(sirRSIItem.ELDENIAItemNumber, txtPrintSONumber.Text, CInt(sirRSIItem.Width), CInt(sirRSIItem.Length), sirRSIItem.CALVENEXItemNumber, CInt(txtPrintQty.Text))
 
         UpdatePrintingState()
-        _tagManager.CALVENEXNumber = _printRun.CALVENEXNumber
+        _tagManager.ItemNumber = _printRun.CALVENEXNumber
 
         'Set the controls for the run
         btnLabel.Enabled = False
-        btnPrintingLevel.Text = My.Resources.Button_AllFields
-        btnPrintingLevel.Enabled = True
+        btnPrintPause.Text = My.Resources.Button_AllFields
+        btnPrintPause.Enabled = True
         cboOverallScalingMode.Enabled = False
         cboPrinterTray.Enabled = False
 
-        pbRunStatus.Position = 0
+        ProgressBarControl1.Position = 0
         ' The progress bar runs from 0 up to the run's quantity.
-        pbRunStatus.Properties.Maximum = _printRun.PrintQuantity
-        lblRunStatus.Text = String.Format(My.Resources.Status_PrintQuantity, _printRun.PrintQuantity)
+        ProgressBarControl1.Properties.Maximum = _printRun.PrintQuantity
+        lblPrintingLabels.Text = String.Format(My.Resources.Status_PrintQuantity, _printRun.PrintQuantity)
 
         ' Every new run starts at all fields, which matches the button text set above.
         _printingLevel = PrintingLevel.AllFields
@@ -223,12 +223,12 @@ Partial Public Class frmMain
         Select Case _printingLevel
             Case PrintingLevel.AllFields
                 _printingLevel = PrintingLevel.QuantityOnly
-                btnPrintingLevel.Text = My.Resources.Button_QuantityOnly
+                btnPrintPause.Text = My.Resources.Button_QuantityOnly
             Case PrintingLevel.QuantityOnly
                 _printingLevel = PrintingLevel.AllFields
                 ' A printer error is reported only when switching back to all fields.
                 ReportPrinterError()
-                btnPrintingLevel.Text = My.Resources.Button_AllFields
+                btnPrintPause.Text = My.Resources.Button_AllFields
         End Select
     End Sub
 

@@ -27,7 +27,7 @@ Partial Public Class frmMain
     ''' </summary>
     Private Sub ApplyPrintMode(ByVal isStartup As Boolean)
         Me._printingLevel = CType(ResourceNumberReader.ReadInt32(844), PrintingLevel)
-        Me.txtQty.Enabled = ResourceNumberReader.ReadInt32(848) <> 0
+        Me.txtPrintQty.Enabled = ResourceNumberReader.ReadInt32(848) <> 0
         If isStartup Then
             Me.txtJobNumber.EditValue = Nothing
             Me.txtItemNumber.EditValue = Nothing
@@ -63,9 +63,9 @@ Partial Public Class frmMain
             readerConnected = Me._barcodeEngine.DeviceCount > 0
         End If
         Dim statusText As String = ResourceStringReader.ReadString(2542) & If(readerConnected, ResourceStringReader.ReadString(2527), ResourceStringReader.ReadString(2510))
-        lblTagStatus.Text = statusText
-        lblTagStatus.ForeColor = If(readerConnected, My.Resources.FriendlyMessageColor_Status_Good, My.Resources.FriendlyMessageColor_Status_Bad)
-        lblTagStatus.BackColor = If(readerConnected, My.Resources.FriendlyMessageColor_Action_Good, My.Resources.FriendlyMessageColor_Action_Bad)
+        lblBarcodeStatus.Text = statusText
+        lblBarcodeStatus.ForeColor = If(readerConnected, My.Resources.FriendlyMessageColor_Status_Good, My.Resources.FriendlyMessageColor_Status_Bad)
+        lblBarcodeStatus.BackColor = If(readerConnected, My.Resources.FriendlyMessageColor_Action_Good, My.Resources.FriendlyMessageColor_Action_Bad)
     End Sub
 
     ''' <summary>
@@ -98,11 +98,11 @@ Partial Public Class frmMain
                 Me.txtRFIDStatus.ForeColor = My.Resources.FriendlyMessageColor_Status_Good
                 ' A completed run returns early, so no next-label status is shown and nothing more
                 ' is printed.
-                If Me._printRun.IsComplete Then
+                If Me._printRun.IsDone Then
                     Me._printingLevel = CType(ResourceNumberReader.ReadInt32(964), PrintingLevel)
                     Me.txtRFIDStatus.ForeColor = My.Resources.FriendlyMessageColor_Status_Good
-                    Me.btnNewRun.Enabled = ResourceNumberReader.ReadInt32(968) <> 0
-                    Me.btnStartRun.Enabled = ResourceNumberReader.ReadInt32(972) <> 0
+                    Me.btnPrintCancel.Enabled = ResourceNumberReader.ReadInt32(968) <> 0
+                    Me.btnPrintStart.Enabled = ResourceNumberReader.ReadInt32(972) <> 0
                     SetMessageBox(ResourceStringReader.ReadString(2700), CType(ResourceNumberReader.ReadInt32(976), MessageBoxButtons), CType(ResourceNumberReader.ReadInt32(980), MessageBoxIcon), CType(ResourceNumberReader.ReadInt32(984), MessageBoxDefaultButton), CType(ResourceNumberReader.ReadInt32(988), MessageBoxOptions))
                     Return
                 End If
@@ -122,8 +122,8 @@ Partial Public Class frmMain
             ' resource values.
             Me._printingLevel = CType(ResourceNumberReader.ReadInt32(1020), PrintingLevel)
             Me.txtRFIDStatus.ForeColor = My.Resources.FriendlyMessageColor_Action_Bad
-            Me.btnNewRun.Enabled = ResourceNumberReader.ReadInt32(1024) <> 0
-            Me.btnStartRun.Enabled = ResourceNumberReader.ReadInt32(1028) <> 0
+            Me.btnPrintCancel.Enabled = ResourceNumberReader.ReadInt32(1024) <> 0
+            Me.btnPrintStart.Enabled = ResourceNumberReader.ReadInt32(1028) <> 0
             SetMessageBox(ResourceStringReader.ReadString(2922), CType(ResourceNumberReader.ReadInt32(1032), MessageBoxButtons), CType(ResourceNumberReader.ReadInt32(1036), MessageBoxIcon), CType(ResourceNumberReader.ReadInt32(1040), MessageBoxDefaultButton), CType(ResourceNumberReader.ReadInt32(1044), MessageBoxOptions))
         End If
     End Sub
@@ -131,15 +131,15 @@ Partial Public Class frmMain
     Private Sub ReportPrinterError()
         ' Needs a current tag and a printer control. Unlike the status refresh, there is no
         ' Nothing check here.
-        Dim tagData As String = Me._tagManager.CurrentTag.ToString()
+        Dim tagData As String = Me._tagManager.GetNextTag().ToString()
         tagData = tagData.Replace(ResourceStringReader.ReadString(2985), ResourceStringReader.ReadString(2996))
         tagData = tagData.Replace(ResourceStringReader.ReadString(3007), "")
-        Dim labelRtf As String = RtfLabel.Create(tagData, Me._printRun)
+        Dim labelRtf As String = RTFLabel.BuildLabelFormatAsString(tagData, Me._printRun)
         ' Both the tag text and the full RTF are logged before printing, so they are recorded even
         ' if the print call throws.
         Logger.Log(CType(ResourceNumberReader.ReadInt32(1048), Logger.LogLevel), ResourceStringReader.ReadString(3010) & tagData)
         Logger.Log(CType(ResourceNumberReader.ReadInt32(1056), Logger.LogLevel), ResourceStringReader.ReadString(3037) & labelRtf)
-        Me._printerControl.Print(labelRtf)
+        Me._printerControl.SendLabelFormat(labelRtf)
     End Sub
 
     Private Sub OpenPrintLog()

@@ -63,11 +63,11 @@ Partial Public Class frmMain
                                 Else
                                     ' The rejected row is rejoined with tabs so the log shows it
                                     ' as it appears in the file.
-                                    logWriteLine(LogLevel.Information, "Record not added to list: {0}", String.Join(ControlChars.Tab, toLoad))
+                                    WriteToLog(LogLevel.Information, "Record not added to list: {0}", String.Join(ControlChars.Tab, toLoad))
                                 End If
                             End If
                         Catch ex As Exception
-                            logWriteLine(LogLevel.Exception, "Unable to load item from file. Current Line: {0}  Error Line: {1}", parser.LineNumber, parser.ErrorLineNumber)
+                            WriteToLog(LogLevel.Exception, "Unable to load item from file. Current Line: {0}  Error Line: {1}", parser.LineNumber, parser.ErrorLineNumber)
                         End Try
                     End While
                 End With
@@ -75,7 +75,7 @@ Partial Public Class frmMain
 
             ' The count is records kept, not lines read, so skipped and duplicate rows are not
             ' included.
-            logWriteLine(LogLevel.Information, "Load of {0} from file completed.", _itemRecords.Count)
+            WriteToLog(LogLevel.Information, "Load of {0} from file completed.", _itemRecords.Count)
 
             If _itemRecords.Count = 0 Then
                 MessageBox.Show("No records were loaded from the file.", "No Items", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
@@ -117,7 +117,7 @@ Partial Public Class frmMain
 
         startTimer.Stop()
 
-        logWriteLine(LogLevel.Information, "Load of {0} items from file in {1} completed.", _itemRecords.Count, startTimer.Elapsed)
+        WriteToLog(LogLevel.Information, "Load of {0} items from file in {1} completed.", _itemRecords.Count, startTimer.Elapsed)
 
         e.Result = 1
     End Sub
@@ -132,13 +132,13 @@ Partial Public Class frmMain
     Private Sub OnWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
         ' Display the Main Form.
         Me.Enabled = True
-        pnlLoading.Visible = False
+        ppLoading.Visible = False
 
         If Not e.Cancelled Then
             ' Error and Cancelled are checked before Result, because reading Result on a failed or
             ' cancelled run throws.
             If e.Error IsNot Nothing Then
-                logWriteLine(LogLevel.Exception, "Load Failed: {0}", e.Error)
+                WriteToLog(LogLevel.Exception, "Load Failed: {0}", e.Error)
                 Return
             End If
 
@@ -168,15 +168,15 @@ Partial Public Class frmMain
         ' arguments.
         LoadPanel()
         ' BringToFront keeps the panel above the form's other controls while it is shown.
-        pnlMessage.BringToFront()
-        pnlMessage.Visible = True
+        pnlPrintStatusNotification.BringToFront()
+        pnlPrintStatusNotification.Visible = True
     End Sub
 
     ''' <summary>
     ''' Hides the message panel.
     ''' </summary>
     Private Sub UpdatePrintingState()
-        pnlMessage.Visible = False
+        pnlPrintStatusNotification.Visible = False
     End Sub
 
     ''' <summary>
@@ -184,8 +184,8 @@ Partial Public Class frmMain
     ''' </summary>
     Protected Sub LoadPanel()
         lblIcon.ImageIndex = MapIconToLogLevel(_messageIcon)
-        lblMessage.Text = _lastMessage
-        lblMessage.TextAlign = GetAlignmentForOptions(_messageOptions)
+        lblPrintStatus.Text = _lastMessage
+        lblPrintStatus.TextAlign = GetAlignmentForOptions(_messageOptions)
         ConfigureButtons(_messageButtons, _messageDefaultButton)
     End Sub
 
@@ -237,7 +237,7 @@ Partial Public Class frmMain
     ''' Shows the buttons needed for the current message.
     ''' </summary>
     Private Sub ConfigureButtons(buttons As MessageBoxButtons, defaultButton As MessageBoxDefaultButton)
-        Dim messageButtons As DevExpress.XtraEditors.SimpleButton() = {btnPrimaryAction, btnSecondaryAction, btnReset}
+        Dim messageButtons As DevExpress.XtraEditors.SimpleButton() = {btnPrintStatusOK, btnPrintStatusCancel, btnPrintStatusResume}
         Dim results As List(Of DialogResult)
         Dim defaultIndex, offset As Integer
 
@@ -251,7 +251,7 @@ Partial Public Class frmMain
         ' with the 0-based position among shown buttons, so any other value focuses no button.
         defaultIndex = MapStatusCode(CInt(_messageDefaultButton))
         ' Buttons fill from the right. For example, OKCancel gives two results, so offset is 1 and
-        ' btnSecondaryAction and btnReset are used while btnPrimaryAction stays hidden. More than
+        ' btnPrintStatusCancel and btnPrintStatusResume are used while btnPrintStatusOK stays hidden. More than
         ' three results would give a negative offset.
         offset = messageButtons.Length - results.Count
 

@@ -2,9 +2,9 @@ Option Strict On
 Option Explicit On
 
 Imports DevExpress.XtraEditors
-Imports NorthernApex
-Imports NorthernApex.CabineTRACK.AWC
-Imports NorthernApex.FTDI
+Imports RenleTro
+Imports RenleTro.CabineTRACK.AWC
+Imports RenleTro.FTDI
 Imports Singletons
 
 Partial Public Class frmMain
@@ -166,7 +166,7 @@ Partial Public Class frmMain
 
             Me.tsbClearConfig.Enabled = False
 
-            Me.ReaderControl.AntennaPort = ResourceNumberReader.ReadInt32(1492)
+            Me.ReaderControl.Antenna = CType(ResourceNumberReader.ReadInt32(1492), RenleTro.RFID.ThingMagic.Antennas)
 
         End If
 
@@ -178,17 +178,17 @@ Partial Public Class frmMain
             ' We are ready to print.
             ' First configure the necessary fields.
             Me.tsbClearConfig.Enabled = False
-            Dim theResult As Boolean = Me.ReaderControl.StartReading(ResourceNumberReader.ReadInt32(1504))
+            Me.ReaderControl.StartReadTag(ResourceNumberReader.ReadInt32(1504))
 
-            Me.txtItemNumScan.BackColor = SystemColors.Window
-            Me.txtItemNumScan.ForeColor = Color.Black
+            Me.txtValidateItemNumber.BackColor = SystemColors.Window
+            Me.txtValidateItemNumber.ForeColor = Color.Black
             ' Print is enabled only when the stored value is nonzero.
             Me.tsbPrint.Enabled = ResourceNumberReader.ReadInt32(1508) <> 0
 
             Me.txtItemNumber.Text = Nothing
             Me.tslStatus.Text = String.Empty
             Me.txtID.Text = Nothing
-            Me.lblScanPrompt.BackColor = Color.White
+            Me.lblScanning.BackColor = Color.White
 
             SetRunMode(CType(ResourceNumberReader.ReadInt32(1512), RunModes))
 
@@ -199,7 +199,7 @@ Partial Public Class frmMain
     Protected Function ValidateValidationItemNum(ByVal Ctrl As Control) As Boolean
         ' These are cleared first so that a failed or empty scan leaves no stale item name, status
         ' or item number behind.
-        Me.lblItemName.Text = Nothing
+        Me.lblValidateItemDescription.Text = Nothing
         Me.tslStatus.Text = String.Empty
         _currentItemNumber = Nothing
 
@@ -209,9 +209,9 @@ Partial Public Class frmMain
         Else
             Dim theItemNumber As String = Ctrl.Text.Trim()
 
-            ' Only trimmed text containing a comma is looked up. For example, "A,1" goes to
-            ' TryGetItem, while "A1" fails validation without a lookup.
-            If theItemNumber Like "*,*" Then
+            ' Only trimmed text containing a dash, as item numbers do, is looked up. For example,
+            ' "A-1" goes to TryGetItem, while "A1" fails validation without a lookup.
+            If theItemNumber Like "*-*" Then
                 ' First we need to look up the item record.
                 Dim theRecord As ItemRecord = Nothing
 
@@ -221,10 +221,10 @@ Partial Public Class frmMain
                     Exit Function
                 Else
                     ' The item number kept is the one from the stored record, not the typed text.
-                    _currentItemNumber = theRecord.AWCItemNumber
+                    _currentItemNumber = theRecord.CALVENEXItemNumber
 
-                    Me.lblItemName.Text = theRecord.Name
-                    Me.tslStatus.Text = String.Format("Configuration for item '{0}' not yet complete.  Please short reader, then scan or key in correct barcode now", theRecord.AWCItemNumber)
+                    Me.lblValidateItemDescription.Text = theRecord.Description
+                    Me.tslStatus.Text = String.Format("Configuration for item '{0}' not yet complete.  Please short reader, then scan or key in correct barcode now", theRecord.CALVENEXItemNumber)
                     ValidateValidationItemNum = True
                     Exit Function
                 End If
@@ -240,12 +240,12 @@ Partial Public Class frmMain
 
         ' Each change alternates red and yellow so the field visibly flashes while scanning. Any
         ' other starting colour goes to red first.
-        If Me.txtItemNumScan.BackColor = Color.Red Then
-            Me.txtItemNumScan.BackColor = Color.Yellow
-            Me.txtItemNumScan.ForeColor = Color.Black
+        If Me.txtValidateItemNumber.BackColor = Color.Red Then
+            Me.txtValidateItemNumber.BackColor = Color.Yellow
+            Me.txtValidateItemNumber.ForeColor = Color.Black
         Else
-            Me.txtItemNumScan.BackColor = Color.Red
-            Me.txtItemNumScan.ForeColor = Color.White
+            Me.txtValidateItemNumber.BackColor = Color.Red
+            Me.txtValidateItemNumber.ForeColor = Color.White
         End If
 
     End Sub
@@ -257,7 +257,7 @@ Partial Public Class frmMain
             If ReaderControl Is Nothing Then
                 Return False
             Else
-                Return ReaderControl.DeviceConnected
+                Return ReaderControl.IsConnected
             End If
         End Get
     End Property
@@ -292,7 +292,7 @@ Partial Public Class frmMain
         End Try
     End Sub
 
-    Private Sub OnReaderInformationChanged(ByVal sender As MXeControl, ByVal info As NorthernApex.RFID.ThingMagic.ReaderInformation)
+    Private Sub OnReaderInformationChanged(ByVal sender As MXeControl, ByVal info As RenleTro.RFID.ThingMagic.ReaderInformation)
         Try
             If Me.InvokeRequired Then
                 Me.BeginInvoke(New MXeControl.ReaderInformationChangeDelegate(AddressOf Me.OnReaderInformationChanged), New Object() {sender, info})

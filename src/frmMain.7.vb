@@ -57,7 +57,7 @@ Partial Public Class frmMain
 
     Private Sub UpdateShiftLabel()
 
-        lblCurrentShift.Text = String.Format("Shift {0} - Next Change: {1}", Shifts.CurrentShift.ToString, Shifts.NextShiftChangeTime)
+        lblCurrentShift.Text = String.Format("Shift {0} - Next Change: {1}", Shifts.CurrentShiftNum.ToString, Shifts.NextStartShiftDateTime)
 
     End Sub
 
@@ -67,13 +67,13 @@ Partial Public Class frmMain
         Dim statusColor As Color = SystemColors.Control
         Dim increment As Integer = 0
 
-        lblLastTagId.Text = Nothing
-        lblAWCData.Text = Nothing
+        lblTagData.Text = Nothing
+        lblValidateFullTagData.Text = Nothing
 
         ' With several tags in one read, neither count changes and the screen turns red. With no
         ' tags, the labels are cleared and the colour resets to Control.
         If tags.Count > 1 Then
-            lblLastTagId.Text = String.Format("Multiple Tags ({0})", tags.Count.ToString)
+            lblTagData.Text = String.Format("Multiple Tags ({0})", tags.Count.ToString)
             statusColor = Color.Red
         ElseIf tags.Count = 1 Then
 
@@ -90,7 +90,7 @@ Partial Public Class frmMain
             Dim awcTag As AWC96 = TryCast(tag.EPCData, AWC96)
 
             If awcTag Is Nothing Then
-                lblLastTagId.Text = "Not a AWC Tag"
+                lblTagData.Text = "Not a AWC Tag"
                 statusColor = Color.Red
 
                 ' A tag that is not AWC96 is counted in _columnOffset, the same as a tag with a
@@ -99,12 +99,12 @@ Partial Public Class frmMain
 
             Else
 
-                lblAWCData.Text = awcTag.SerialNumber
+                lblValidateFullTagData.Text = awcTag.SerialNumber
 
-                lblLastTagId.Text = awcTag.ItemNumber
+                lblTagData.Text = awcTag.ItemNumber
 
                 ' A matching item number is counted in _mismatchCount, which is shown in
-                ' lblNozzleCount.
+                ' lblValidatePassCount.
                 If awcTag.ItemNumber = _currentItemNumber Then
                     _mismatchCount += increment
                     statusColor = Color.Green
@@ -117,10 +117,10 @@ Partial Public Class frmMain
             End If
         End If
 
-        lblNozzleCount.Text = _mismatchCount.ToString
-        lblOccupyCount.Text = _columnOffset.ToString
+        lblValidatePassCount.Text = _mismatchCount.ToString
+        lblValidateFailCount.Text = _columnOffset.ToString
 
-        pnlMainContainer.BackColor = statusColor
+        pnlObsInfo.BackColor = statusColor
 
 
     End Sub
@@ -134,13 +134,13 @@ Partial Public Class frmMain
         If Not ReaderControl Is Nothing Then
 
             xModeActive = IsReadOnlyMode
-            statusText = ReaderControl.ModuleNumber
+            statusText = ReaderControl.ComPort
 
         End If
 
-        lblIsMxeActive.Text = String.Format("MXe Mode: {0}", statusText)
-        lblIsMxeActive.BackColor = If(xModeActive, Color.Black, SystemColors.Control)
-        lblIsMxeActive.ForeColor = If(xModeActive, Color.Green, Color.Red)
+        lblReaderStatus.Text = String.Format("MXe Mode: {0}", statusText)
+        lblReaderStatus.BackColor = If(xModeActive, Color.Black, SystemColors.Control)
+        lblReaderStatus.ForeColor = If(xModeActive, Color.Green, Color.Red)
 
     End Sub
 
@@ -148,7 +148,7 @@ Partial Public Class frmMain
     Private Sub OnMenuButtonClick(sender As Object, e As EventArgs)
 
         ' The menu is anchored at the button's bottom-left corner and opens upward.
-        ctxShiftMenu.Show(btnShiftSummary.PointToScreen(New Point(0, btnShiftSummary.Height)), ToolStripDropDownDirection.AboveRight)
+        cmsMenu.Show(btnMenu.PointToScreen(New Point(0, btnMenu.Height)), ToolStripDropDownDirection.AboveRight)
 
     End Sub
 
@@ -163,67 +163,67 @@ Partial Public Class frmMain
 
         Dim cancelled As Boolean = False
         ' Returns True only when the transformed entry equals the stored value. A wrong password
-        ' still opens the options form, with passwordValid False. Only closing the password dialog
-        ' without OK skips the form.
+        ' still opens the options form, view-only. Only closing the password dialog without OK
+        ' skips the form.
         Dim passwordValid As Boolean = CheckPasswordEntry(App.Configuration.SettingsPassword, cancelled)
 
         If cancelled Then Exit Sub
 
-        Using optionsForm As New frmOptions(passwordValid)
+        Using optionsForm As New frmOptions(Not passwordValid)
 
             'Temp Values
 
             Dim oldAlarmThreshold = App.Configuration.VelocityAlarmThreshold
-            Dim oldPrinterPortName = App.Configuration.PrinterPortName
+            Dim oldPrinterPortName = App.Configuration.PrinterConfig
             Dim oldNumberOfAreas = App.Configuration.AwcDefaultNumberOfAreas
             Dim oldNumberOfRows = App.Configuration.AwcDefaultNumberOfRows
             Dim oldNumberOfColumns = App.Configuration.AwcDefaultNumberOfColumns
-            Dim oldShiftLength = App.Configuration.ShiftLength
-            Dim oldShiftTiming = App.Configuration.ShiftTiming
-            Dim oldShiftChangeTimeoutLength = App.Configuration.ShiftChangeTimeoutLength
-            Dim oldStorageLocation = App.Configuration.StorageLocation
+            Dim oldShiftLength = App.Configuration.Shift1Start
+            Dim oldShiftTiming = App.Configuration.Shift2Start
+            Dim oldShiftChangeTimeoutLength = App.Configuration.Shift3Start
+            Dim oldStorageLocation = App.Configuration.SavedItemsPath
 
 
             optionsForm.ShowDialog()
 
-            If App.Configuration.StorageLocation <> oldStorageLocation Then
+            If App.Configuration.SavedItemsPath <> oldStorageLocation Then
                 LoadItemsFromFile()
             End If
 
 
-            If App.Configuration.PrinterPortName <> oldPrinterPortName Then
+            If App.Configuration.PrinterConfig <> oldPrinterPortName Then
 
-                _printerControl.Disconnect(1000)
-                _printerControl.PortName = App.Configuration.PrinterPortName
-                _printerControl.Connect()
+                _printerControl.Stop(1000)
+                _printerControl.SetIPAddress(App.Configuration.PrinterConfig)
+                _printerControl.Start()
 
             End If
 
             ' Make our changes (if any)
 
-            If App.Configuration.ShiftLength <> oldShiftLength OrElse
-               App.Configuration.ShiftTiming <> oldShiftTiming OrElse
-               App.Configuration.ShiftChangeTimeoutLength <> oldShiftChangeTimeoutLength Then
+            If App.Configuration.Shift1Start <> oldShiftLength OrElse
+               App.Configuration.Shift2Start <> oldShiftTiming OrElse
+               App.Configuration.Shift3Start <> oldShiftChangeTimeoutLength Then
 
                 ' TagManager is built from the ShiftManager, so it is rebuilt after a new one is
                 ' created. The ElseIf below covers layout changes when shifts did not change.
-                Shifts = ShiftManager.Init(
-                                          App.Configuration.ShiftLength,
-                                          App.Configuration.ShiftTiming,
-                                          App.Configuration.ShiftChangeTimeoutLength
+                Shifts = New ShiftManager(
+                                          App.Configuration.Shift1Start,
+                                          App.Configuration.Shift2Start,
+                                          App.Configuration.Shift3Start
                                           )
 
-                AddHandler Shifts.OnShiftChanged, AddressOf OnShiftChanged
+                AddHandler Shifts.OnShiftChange, AddressOf OnShiftChanged
 
                 UpdateShiftLabel()
 
-                _tagManager = TagManager.Init(Shifts)
+                _tagManager = New TagManager(Shifts)
 
             ElseIf App.Configuration.AwcDefaultNumberOfAreas <> oldNumberOfAreas OrElse
                    App.Configuration.AwcDefaultNumberOfRows <> oldNumberOfRows OrElse
                    App.Configuration.AwcDefaultNumberOfColumns <> oldNumberOfColumns Then
 
-                _tagManager = TagManager.Init(Shifts)
+                _tagManager = New TagManager(Shifts)
 
             End If
 
@@ -231,9 +231,9 @@ Partial Public Class frmMain
 
                 ' The reader is dropped when it is not in read-only mode or its module number
                 ' differs. The block below then reconnects it with the configured number.
-                If Not IsReadOnlyMode OrElse ReaderControl.ModuleNumber <> App.Configuration.MXeModuleNumber Then
+                If Not IsReadOnlyMode OrElse ReaderControl.ComPort <> App.Configuration.RFIDReaderPort Then
 
-                    ReaderControl.Disconnect(1000)
+                    ReaderControl.Stop(1000)
 
                 End If
 
@@ -241,8 +241,8 @@ Partial Public Class frmMain
 
             If Not ReaderControl.IsConnected Then
 
-                ReaderControl.ModuleNumber = App.Configuration.MXeModuleNumber
-                ReaderControl.Connect()
+                ReaderControl.ComPort = App.Configuration.RFIDReaderPort
+                ReaderControl.Start()
 
             End If
 
@@ -263,7 +263,7 @@ Partial Public Class frmMain
         Dim dlg As New frmEnterPassword
 
         Try
-            If dlg.ShowDialog = Windows.Forms.DialogResult.OK Then
+            If dlg.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                 If Password.Get(dlg.GetPasswordValue) = EncryptedValidPassword Then
                     ResultCancelled = True
                 Else

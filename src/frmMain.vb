@@ -46,6 +46,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Six or more digits with no upper limit, so "123456" and a 20-digit code both match.
     ''' </summary>
+    Private Const RSIItemCriteria As String = ItemNumberPattern
     Private Const NumericCodePattern As String = "^[0-9]{6,}$"
     ''' <summary>
     ''' An uppercase prefix that may hold hyphens, then one or more Z, digits, a literal "W#"

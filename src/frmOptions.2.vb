@@ -42,10 +42,10 @@ Partial Public Class frmOptions
             Next
         End If
 
-        cboFilters.Items.Clear()
+        filterValueComboBox.Items.Clear()
         For Each itm As AWC96.FilterValues In [Enum].GetValues(GetType(AWC96.FilterValues))
             ' NONE is left out, so list positions do not line up with enum values.
-            If itm.ToString <> "NONE" Then cboFilters.Items.Add(String.Format("{0}", itm))
+            If itm.ToString <> "NONE" Then filterValueComboBox.Items.Add(String.Format("{0}", itm))
         Next
 
         _formValidator = New FormValidator()
@@ -53,11 +53,11 @@ Partial Public Class frmOptions
         LoadSettings()
     End Sub
     Private Sub ValidateAndSave(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        ' The current password is trimmed before comparing; the new entries must match exactly
-        ' before being trimmed and saved.
-        If txtCurrentPassword2.Text.Trim() = App.Configuration.Password Then
+        ' The current password is trimmed and hashed before comparing; the new entries must match
+        ' exactly before being trimmed, hashed and saved.
+        If Password.Get(txtCurrentPassword2.Text.Trim()) = App.Configuration.SettingsPassword Then
             If txtNewPassword12.Text = txtNewPassword22.Text Then
-                App.Configuration.Password = txtNewPassword12.Text.Trim()
+                App.Configuration.SettingsPassword = Password.Get(txtNewPassword12.Text.Trim())
                 App.Configuration.Save()
                 txtCurrentPassword2.Text = Nothing
                 txtNewPassword12.Text = Nothing
@@ -75,9 +75,9 @@ Partial Public Class frmOptions
     End Sub
 
     Private Sub ConfirmOk(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        ' DialogResult is set only after validation passes, so the dialog stays open on invalid
-        ' input.
-        If (ValidateForm()) Then
+        ' ValidateForm returns True when a check fails, so settings are saved and DialogResult is
+        ' set only when it returns False; the dialog stays open on invalid input.
+        If Not ValidateForm() Then
             SaveSettings()
 
             Me.DialogResult = Windows.Forms.DialogResult.OK
@@ -99,8 +99,8 @@ Partial Public Class frmOptions
             Case 0 : rgLabelZoneType.SelectedIndex = 0
             Case 1 : rgLabelZoneType.SelectedIndex = 1
         End Select
-        cboFilters.SelectedIndex = App.Configuration.DefaultFilter
-        txtActivityTimeout.Text = App.Configuration.ActivityTimeout.ToString()
+        filterValueComboBox.SelectedIndex = App.Configuration.DefaultFilter
+        spnActivityTimeout.Text = App.Configuration.ActivityTimeout.ToString()
         _formValidator.AddNumericValidation(Me.mtxtNumberOfLabels, App.Configuration.LabelZoneCount, 0UI, 999UI, False, False)
         _formValidator.AddNumericValidation(Me.nudTargetDefault_TargetMin, App.Configuration.DefaultTargetMin, 0UI, 999UI, False, False)
 
@@ -111,7 +111,16 @@ Partial Public Class frmOptions
 
         ' A saved printer that is not attached gives -1 and clears the selection.
         cboPrinters_FTDI.SelectedIndex = cboPrinters_FTDI.FindStringExact(App.Configuration.Printer_FTDI)
-        _formValidator.AddNumericValidation(Me.txtRFIDPower2, App.Configuration.RFIDPower, 0.0, 31.5, 2, False, False)
+        _formValidator.AddNumericValidation(Me.txtRFIDPower2, App.Configuration.RFIDReadPower, 0.0, 31.5, 2, False, False)
         _formValidator.AddRequiredValidation(Me.txtSMTPServerName2, App.Configuration.SMTPServerName)
+        shift1StartPicker.Value = System.DateTime.Now().Date.Add(App.Configuration.Shift1Start)
+        shift2StartPicker.Value = System.DateTime.Now().Date.Add(App.Configuration.Shift2Start)
+        shift3StartPicker.Value = System.DateTime.Now().Date.Add(App.Configuration.Shift3Start)
+        txtFromAddress2.Text = App.Configuration.EmailFromAddress
+        txtToAddress2.Text = App.Configuration.EmailToAddress
+        chkEnableEmailNotifications2.Checked = App.Configuration.EmailNotificationsEnabled
+        cboRFIDRegion.SelectedIndex = App.Configuration.RFIDRegion
+        fileLocationTextBox.Text = App.Configuration.SavedItemsPath
+        zebraPrinterIpTextBox.Text = App.Configuration.PrinterConfig
     End Sub
 End Class

@@ -21,16 +21,16 @@ Partial Public Class frmOptions
         Else
             ' Shift start times must be strictly increasing. Equal times fail too: Shift1 06:00
             ' and Shift2 06:00 stops here.
-            Dim ts As TimeSpan = dtpShift1Start.Value.TimeOfDay
-            If ts.CompareTo(dtpShift2Start.Value.TimeOfDay) >= 0 Then
+            Dim ts As TimeSpan = shift1StartPicker.Value.TimeOfDay
+            If ts.CompareTo(shift2StartPicker.Value.TimeOfDay) >= 0 Then
                 Dim Result = MessageBox.Show("Inactivity Automatic Admin Lock Timeout is set to a large value.  We recommend 2 minutes or less.  Do you wish to continue?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
-                dtpShift2Start.Focus()
+                shift2StartPicker.Focus()
                 Return True
             Else
-                ts = dtpShift2Start.Value.TimeOfDay
-                If ts.CompareTo(dtpShift3Start.Value.TimeOfDay) >= 0 Then
+                ts = shift2StartPicker.Value.TimeOfDay
+                If ts.CompareTo(shift3StartPicker.Value.TimeOfDay) >= 0 Then
                     Dim Result = MessageBox.Show("Inactivity Automatic Logout Timeout is set to a large value.  We recommend 1 minute or less.  Do you wish to continue?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
-                    dtpShift3Start.Focus()
+                    shift3StartPicker.Focus()
                     Return True
                 ElseIf Not _formValidator.IsValid(txtFromAddress2) Then
                     Dim Result = MessageBox.Show("Shared inventory folder should be set to a valid path.  Path information can also contain computer names and shared folder names.  (E.g.: \\MyPC\MySharedFolder or \\192.168.0.10\MySharedFolder)" & vbCr & vbCr & "Do you wish to proceed anyways?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
@@ -65,17 +65,19 @@ Partial Public Class frmOptions
 
         ' IsNumeric accepts decimals, so CInt rounds them ("27.6" gives 28). Text outside the
         ' Int32 range throws OverflowException.
-        App.Configuration.RFIDPower = CInt(txtRFIDPower2.Text)
+        App.Configuration.RFIDReadPower = CInt(txtRFIDPower2.Text)
         App.Configuration.RFIDRegion = cboRFIDRegion.SelectedIndex
         ' CByte accepts only 0 to 255. A value outside that range throws OverflowException.
-        App.Configuration.ActivityTimeout = CByte(nudActivityTimeout.Value)
+        App.Configuration.ActivityTimeout = CByte(spnActivityTimeout.Value)
         App.Configuration.EmailFromAddress = Trim(txtFromAddress2.Text)
         App.Configuration.EmailToAddress = Trim(txtToAddress2.Text)
+        App.Configuration.SavedItemsPath = Trim(fileLocationTextBox.Text)
+        App.Configuration.PrinterConfig = Trim(zebraPrinterIpTextBox.Text)
 
         ' Only TimeOfDay is stored, and the date part of the picker is discarded.
-        App.Configuration.Shift1Start = StripFractionalSeconds(dtpShift1Start.Value.TimeOfDay)
-        App.Configuration.Shift2Start = StripFractionalSeconds(dtpShift2Start.Value.TimeOfDay)
-        App.Configuration.Shift3Start = StripFractionalSeconds(dtpShift3Start.Value.TimeOfDay)
+        App.Configuration.Shift1Start = StripFractionalSeconds(shift1StartPicker.Value.TimeOfDay)
+        App.Configuration.Shift2Start = StripFractionalSeconds(shift2StartPicker.Value.TimeOfDay)
+        App.Configuration.Shift3Start = StripFractionalSeconds(shift3StartPicker.Value.TimeOfDay)
 
         App.Configuration.EmailNotificationsEnabled = chkEnableEmailNotifications2.Checked
         App.Configuration.SMTPServerName = Trim(txtSMTPServerName2.Text)

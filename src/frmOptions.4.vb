@@ -90,12 +90,12 @@ Partial Public Class frmOptions
     End Sub
 
     Private Sub HandleBrowseClick(sender As Object, e As EventArgs)
-        Dim ofd As OpenFileDialog = OpenFileDialog1
-        ofd.InitialDirectory = txtLabelTemplatesDirectory.Text
+        Dim ofd As OpenFileDialog = itemNumbersOpenFileDialog
+        ofd.InitialDirectory = fileLocationTextBox.Text
         ' On cancel, the text is left as it was. On OK, it becomes the full path of the chosen
         ' file.
         If ofd.ShowDialog() = DialogResult.OK Then
-            txtLabelTemplatesDirectory.Text = ofd.FileName
+            fileLocationTextBox.Text = ofd.FileName
         End If
         ofd = Nothing
     End Sub

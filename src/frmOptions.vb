@@ -104,6 +104,17 @@ Partial Public Class frmOptions
     Friend WithEvents rg900SerialComboBox As System.Windows.Forms.ComboBox
     Friend WithEvents printerPingButton As System.Windows.Forms.Button
     Friend WithEvents connectionRadioGroup As DevExpress.XtraEditors.RadioGroup
+    Friend WithEvents emailNotificationButton As System.Windows.Forms.Button
+    Friend WithEvents spnActivityTimeout As DevExpress.XtraEditors.SpinEdit
+    Friend WithEvents rgLabelZoneType As DevExpress.XtraEditors.RadioGroup
+    Friend WithEvents mtxtNumberOfLabels As System.Windows.Forms.MaskedTextBox
+    Friend WithEvents nudTargetDefault_TargetMin As System.Windows.Forms.NumericUpDown
+    Friend WithEvents dtpStart As System.Windows.Forms.DateTimePicker
+    Friend WithEvents dtpEnd As System.Windows.Forms.DateTimePicker
+    Friend WithEvents dtpReceived As System.Windows.Forms.DateTimePicker
+    Friend WithEvents cboPrinters_FTDI As System.Windows.Forms.ComboBox
+    Friend WithEvents txtRG900Address As System.Windows.Forms.TextBox
+    Friend WithEvents cboRFIDRegion As System.Windows.Forms.ComboBox
 
     ''' <summary>
     ''' This starts as Nothing, so code that reads it must handle the case where no page has been

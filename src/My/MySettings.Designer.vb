@@ -42,5 +42,47 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("True")>
+        Public Property ValidationDisplayImmediate() As Boolean
+            Get
+                Return CType(Me("ValidationDisplayImmediate"), Boolean)
+            End Get
+            Set
+                Me("ValidationDisplayImmediate") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("11")>
+        Public Property RSIItemMaxLength() As Integer
+            Get
+                Return CType(Me("RSIItemMaxLength"), Integer)
+            End Get
+            Set
+                Me("RSIItemMaxLength") = value
+            End Set
+        End Property
+
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("6")>
+        Public Property RSIItemMinLength() As Integer
+            Get
+                Return CType(Me("RSIItemMinLength"), Integer)
+            End Get
+            Set
+                Me("RSIItemMinLength") = value
+            End Set
+        End Property
     End Class
+
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>
+    Friend Module MySettingsProperty
+
+        Friend ReadOnly Property Settings() As Global.CabineTRACK.LabelPrinter.VELRIRA.My.MySettings
+            Get
+                Return Global.CabineTRACK.LabelPrinter.VELRIRA.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace

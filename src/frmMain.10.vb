@@ -17,7 +17,9 @@ Partial Public Class frmMain
         Dim template As String = App.Configuration.LabelTemplatePath
         RTFLabel.LabelFormat = If(String.IsNullOrEmpty(template), RTFLabel.DEFAULT_TEMPLATE, IO.File.ReadAllText(template))
 
-        Me.Enabled = False
+        ' Under Mono a window disabled before it is first shown takes no input once enabled
+        ' again, so the disabling is queued; it still runs before OnWorkerCompleted.
+        BeginInvoke(New MethodInvoker(Sub() Me.Enabled = False))
         ppLoading.Visible = True
         ppLoading.BringToFront()
         bgwRetrieveRFIDTable.RunWorkerAsync()

@@ -138,9 +138,9 @@ Partial Public Class frmMain
         Me.cboPrinterTray.Items.AddRange(New Object() {"Tray 1", "Tray 2"})
         Me.cboRSINumber = New ComboBox With {.Width = 140}
         Me.btnLabel = New Button With {.Text = "Label", .AutoSize = True}
-        Me.grpOptions = New GroupBox With {.Text = "Label Options", .AutoSize = True}
+        Me.grpOptions = New GroupBox With {.Text = "Label Options", .Size = New Size(860, 100)}
         Stack(Me.grpOptions, Flow(Caption("Copies"), Me.nudPrintingCopies, Caption("Label text"), Me.txtLabelText, Caption("Scaling"), Me.cboOverallScalingMode, Caption("Tray"), Me.cboPrinterTray),
-              Flow(Caption("Assisted item"), Me.cboRSINumber, Me.btnLabel)).AutoSize = True
+              Flow(Caption("Assisted item"), Me.cboRSINumber, Me.btnLabel))
         Me.txtJobNumber = New DevExpress.XtraEditors.TextEdit With {.Width = 110}
         Me.txtItemNumber = New DevExpress.XtraEditors.TextEdit With {.Width = 110}
         Me.txtDescription = New DevExpress.XtraEditors.TextEdit With {.Width = 160}
@@ -150,9 +150,9 @@ Partial Public Class frmMain
         Me.lblDescription = New Label With {.AutoSize = True, .Padding = New Padding(0, 6, 0, 0)}
         Me.lblResult = New Label With {.AutoSize = True, .Padding = New Padding(0, 6, 0, 0)}
         Me.dgvLabels = New DataGridView With {.Size = New Size(600, 90), .AllowUserToAddRows = False}
-        Me.grpReview = New GroupBox With {.Text = "Review", .AutoSize = True}
+        Me.grpReview = New GroupBox With {.Text = "Review", .Size = New Size(860, 200)}
         Stack(Me.grpReview, Flow(Caption("Job"), Me.txtJobNumber, Caption("Item"), Me.txtItemNumber, Caption("Description"), Me.txtDescription, Me.btnPair),
-              Flow(Me.lblExpectedCALVENEXItemNumber, Me.lblItemNumber, Me.lblDescription, Me.lblResult), Me.dgvLabels).AutoSize = True
+              Flow(Me.lblExpectedCALVENEXItemNumber, Me.lblItemNumber, Me.lblDescription, Me.lblResult), Me.dgvLabels)
         Stack(Me.tbpPrintLabels, Me.Panel2, Flow(Me.Label5, Me.txtPrintSONumber, Me.Label2, Me.txtPrintQty, Me.btnPrintStart),
               Me.pnlPrintStatus, Me.pnlPrintStatusNotification, Me.grpOptions, Me.grpReview)
 

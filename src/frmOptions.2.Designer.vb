@@ -335,7 +335,7 @@ Partial Class frmOptions
         PlaceRow(Me.tabEmailNotification2, 2, Me.lblFromAdrs2, "From address", Me.txtFromAddress2)
         PlaceRow(Me.tabEmailNotification2, 3, Me.lblToAddress2, "To address", Me.txtToAddress2)
         PlaceRow(Me.tabEmailNotification2, 4, Me.lblSubject2, "Subject", Me.txtSubject2)
-        PlaceRow(Me.tabEmailNotification2, 5, New System.Windows.Forms.Label(), "", Me.btnSendTestEmail2)
+        PlaceRow(Me.tabEmailNotification2, 5, Nothing, Nothing, Me.btnSendTestEmail2)
 
         ' Database
         Me.lblSQLConnectionString2.Name = "lblSQLConnectionString2"
@@ -345,7 +345,7 @@ Partial Class frmOptions
         Me.btnSQLTest2.Text = "Test"
         Me.btnSQLTest2.Size = New System.Drawing.Size(75, 23)
         PlaceRow(Me.tabDatabase2, 0, Me.lblSQLConnectionString2, "SQL connection string", Me.txtSQLConnectionString2)
-        PlaceRow(Me.tabDatabase2, 1, New System.Windows.Forms.Label(), "", Me.btnSQLTest2)
+        PlaceRow(Me.tabDatabase2, 1, Nothing, Nothing, Me.btnSQLTest2)
 
         ' Security
         Me.currentPasswordGroupBox.Name = "currentPasswordGroupBox"
@@ -355,7 +355,7 @@ Partial Class frmOptions
         Me.newPasswordGroupBox.Name = "newPasswordGroupBox"
         Me.newPasswordGroupBox.Text = "New password"
         Me.newPasswordGroupBox.Location = New System.Drawing.Point(10, 80)
-        Me.newPasswordGroupBox.Size = New System.Drawing.Size(480, 124)
+        Me.newPasswordGroupBox.Size = New System.Drawing.Size(480, 130)
         Me.lblCurrentPassword2.Name = "lblCurrentPassword2"
         Me.txtCurrentPassword2.Name = "txtCurrentPassword2"
         Me.lblNewPassword12.Name = "lblNewPassword12"
@@ -371,7 +371,8 @@ Partial Class frmOptions
         Me.btnSetNewPassword3.Size = New System.Drawing.Size(120, 23)
         PlaceRow(Me.currentPasswordGroupBox, 0, Me.lblCurrentPassword2, "Current password", Me.txtCurrentPassword2)
         PlaceRow(Me.newPasswordGroupBox, 0, Me.lblNewPassword12, "New password", Me.txtNewPassword12)
-        PlaceRow(Me.newPasswordGroupBox, 1, Me.lblNewPassword22, "Confirm new password", Me.txtNewPassword22, Me.btnSetNewPassword3)
+        PlaceRow(Me.newPasswordGroupBox, 1, Me.lblNewPassword22, "Confirm new password", Me.txtNewPassword22)
+        PlaceRow(Me.newPasswordGroupBox, 2, Nothing, Nothing, Me.btnSetNewPassword3)
         Me.tabSecurity2.Controls.Add(Me.currentPasswordGroupBox)
         Me.tabSecurity2.Controls.Add(Me.newPasswordGroupBox)
 
@@ -427,13 +428,12 @@ Partial Class frmOptions
     Private Sub PlaceRow(ByVal page As System.Windows.Forms.Control, ByVal row As Integer, ByVal label As System.Windows.Forms.Label,
                          ByVal caption As String, ByVal ParamArray controls() As System.Windows.Forms.Control)
         Dim top As Integer = 20 + row * 32
-        Dim left As Integer = 12
+        Dim left As Integer = 170
         If label IsNot Nothing Then
             label.Text = caption
             label.AutoSize = True
             label.Location = New System.Drawing.Point(12, top + 3)
             page.Controls.Add(label)
-            left = 170
         End If
         For Each c As System.Windows.Forms.Control In controls
             c.Location = New System.Drawing.Point(left, top)

@@ -24,12 +24,14 @@ Partial Public Class frmOptions
             Dim ts As TimeSpan = shift1StartPicker.Value.TimeOfDay
             If ts.CompareTo(shift2StartPicker.Value.TimeOfDay) >= 0 Then
                 Dim Result = MessageBox.Show("Inactivity Automatic Admin Lock Timeout is set to a large value.  We recommend 2 minutes or less.  Do you wish to continue?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
+                StyleButtons(shiftsButton)
                 shift2StartPicker.Focus()
                 Return True
             Else
                 ts = shift2StartPicker.Value.TimeOfDay
                 If ts.CompareTo(shift3StartPicker.Value.TimeOfDay) >= 0 Then
                     Dim Result = MessageBox.Show("Inactivity Automatic Logout Timeout is set to a large value.  We recommend 1 minute or less.  Do you wish to continue?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
+                    StyleButtons(shiftsButton)
                     shift3StartPicker.Focus()
                     Return True
                 ElseIf Not _formValidator.IsValid(txtFromAddress2) Then

@@ -1,5 +1,6 @@
-' Stand-in for the Zebra RFID label printer: serves its raw port on 127.0.0.1, answers the host
-' queries in STX...ETX frames and writes each label format to a numbered file. Not the real printer.
+' Stand-in for the Zebra RFID label printer's raw port: not the real printer.
+' Serves 127.0.0.1, answers the host queries in STX...ETX frames and writes each label format to
+' a numbered file (label-0001.zpl, ...) in the label folder.
 ' Usage: ZebraPrinter.exe [port (9100)] [label folder ("printed" under the current directory)]
 Module Program
 

@@ -105,3 +105,17 @@ Public Module TestSupport
     End Function
 
 End Module
+
+Public Module PrinterStandIn
+
+    ''' <summary>
+    ''' Starts the printer stand-in on 127.0.0.1 and waits until it listens.
+    ''' </summary>
+    Public Function StartPrinter(Port As Integer, Folder As String) As Process
+        Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ZebraPrinter.exe")
+        Dim printer As Process = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} ""{2}""", exe, Port, Folder)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        printer.StandardOutput.ReadLine()
+        Return printer
+    End Function
+
+End Module

@@ -172,10 +172,11 @@ Public Class ShiftManager
       ' Duration() turns a negative gap (next start already passed) into a positive interval.
       Dim NextShiftCheckDelayRawTs As TimeSpan = mNextStartShiftDateTime - Date.Now
       Dim CheckForShiftChangeDelayTicks As TimeSpan = NextShiftCheckDelayRawTs.Duration()
-      ' Within 10 s of the next start, wait exactly the remaining time. Within 10 minutes, poll
+      ' Within 10 s of the next start, wait the remaining time (at least 1 ms: a timer of 0 ms
+      ' throws, and the check then never runs again). Within 10 minutes, poll
       ' every 10 s. Otherwise poll every 10 minutes.
       If (CheckForShiftChangeDelayTicks.TotalMilliseconds <= 10000) Then
-        mShiftCheckTimer.Interval = CInt(CheckForShiftChangeDelayTicks.TotalMilliseconds)
+        mShiftCheckTimer.Interval = Math.Max(1, CInt(CheckForShiftChangeDelayTicks.TotalMilliseconds))
       Else
         If (CheckForShiftChangeDelayTicks.TotalMilliseconds <= 600000) Then
           mShiftCheckTimer.Interval = 10000

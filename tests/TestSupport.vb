@@ -79,19 +79,26 @@ Public Module TestSupport
     Public ReadOnly Dialogs As New List(Of String)
 
     Public Function WithDialogs(Body As Action, Optional Answer As Action(Of Form) = Nothing) As List(Of String)
-        Dim texts As List(Of String) = Dialogs
-        texts.Clear()
-        Dim seen As New HashSet(Of Form)
+        Dialogs.Clear()
+        Watch(Body, Answer, New HashSet(Of Form))
+        Return Dialogs
+    End Function
+
+    ''' <summary>
+    ''' A timer does not tick again while its own Tick runs, so each answer gets a watch of its own
+    ''' for the dialogs that it opens.
+    ''' </summary>
+    Private Sub Watch(Body As Action, Answer As Action(Of Form), Seen As HashSet(Of Form))
         Dim timer As New Timer With {.Interval = 100}
         AddHandler timer.Tick,
             Sub()
                 For Each dialog As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                    If Not dialog.Visible OrElse Not dialog.Modal OrElse Not seen.Add(dialog) Then Continue For
+                    If Not dialog.Visible OrElse Not dialog.Modal OrElse Not Seen.Add(dialog) Then Continue For
                     If dialog.GetType().Name = "MessageBoxForm" Then
-                        texts.Add(CStr(dialog.GetType().GetField("msgbox_text", Any).GetValue(dialog)))
+                        Dialogs.Add(CStr(dialog.GetType().GetField("msgbox_text", Any).GetValue(dialog)))
                         dialog.DialogResult = DialogResult.Cancel
                     ElseIf Answer IsNot Nothing Then
-                        Answer(dialog)
+                        Watch(Sub() Answer(dialog), Answer, Seen)
                     End If
                 Next
             End Sub
@@ -101,8 +108,7 @@ Public Module TestSupport
         Finally
             timer.Dispose()
         End Try
-        Return texts
-    End Function
+    End Sub
 
 End Module
 

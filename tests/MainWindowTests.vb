@@ -65,9 +65,9 @@ Public Class MainWindowTests
             File.AppendAllText(scanner, "Code128 rc1001-4500123" & vbLf)
             Assert.True(WaitFor(Function() main.txtPrintRSIItemNumber.Text = "RC1001"))
             Assert.Equal("4500123", main.txtPrintSONumber.Text)
-            File.AppendAllText(scanner, "Code39 Q12" & vbLf & "Code128 R1002-B" & vbLf)
+            File.AppendAllText(scanner, "Code39 0012" & vbLf & "Code128 R1002-B" & vbLf)
             Assert.True(WaitFor(Function() main.txtPrintRSIItemNumber.Text = "R1002-B"))
-            Assert.Equal("Q12", main.txtPrintQty.Text)
+            Assert.Equal("0012", main.txtPrintQty.Text)
 
             WithDialogs(Sub()
                             File.AppendAllText(scanner, "Code128 XYZ" & vbLf & "Code39 S777" & vbLf)

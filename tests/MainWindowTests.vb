@@ -29,7 +29,7 @@ Public Class MainWindowTests
             Assert.Empty(WithDialogs(Sub() CallPrivate(main, "LoadItemsFromFile")))
             Dim records = DirectCast(GetField(main, "_itemRecords"), SortedList(Of String, ItemRecord))
             Assert.Equal({"R1001-A", "R1002-B"}, records.Keys.ToArray())
-            Assert.Equal("89446-A9160", records("R1001-A").CALVENEXItemNumber)
+            Assert.Equal(" 77311-4413", records("R1001-A").CALVENEXItemNumber)
 
             App.Configuration.SavedItemsPath = Path.Combine(Work, "missing.txt")
             Assert.Equal({"The saved item file could not be found."}, WithDialogs(Sub() CallPrivate(main, "LoadItemsFromFile")))
@@ -47,7 +47,7 @@ Public Class MainWindowTests
         Try
             CallPrivate(main, "LoadItemsFromFile")
             main.txtPrintRSIItemNumber.Text = "R1001-A"
-            Assert.Equal("89446-A9160", main.lblPrintAWCItemNumber.Text)
+            Assert.Equal(" 77311-4413", main.lblPrintAWCItemNumber.Text)
             Assert.Equal("12.5 x 30, grain L", main.lblPrintItemDescription.Text)
             main.txtPrintRSIItemNumber.Text = "R9999-Z"
             Assert.Equal("", main.lblPrintAWCItemNumber.Text)

@@ -38,14 +38,14 @@ Public Class PrintRunTests
             Assert.Throws(Of InvalidCastException)(Sub() CallPrivate(main, "OnItemSelected", Nothing, EventArgs.Empty))
             Assert.Null(GetField(main, "_printRun"))
 
-            ' A good run is set up; sending its first label stops where ReportPrinterError replaces
+            ' A good run is set up and its tag made; sending its first label stops where ReportPrinterError replaces
             ' text named by the hidden table (an empty search string).
             main.txtPrintQty.Text = "3"
-            Assert.Throws(Of ArgumentException)(Sub() CallPrivate(main, "OnItemSelected", Nothing, EventArgs.Empty))
+            Assert.Equal("oldValue", Assert.Throws(Of ArgumentException)(Sub() CallPrivate(main, "OnItemSelected", Nothing, EventArgs.Empty)).ParamName)
             Dim run = DirectCast(GetField(main, "_printRun"), PrintRun)
-            Assert.Equal({"R1001-A", "4500123", "89446-A9160"}, {run.RSIPartNumber, run.SONumber, run.CALVENEXNumber})
+            Assert.Equal({"R1001-A", "4500123", " 77311-4413"}, {run.RSIPartNumber, run.SONumber, run.CALVENEXNumber})
             Assert.Equal(3, run.PrintQuantity)
-            Assert.Equal("89446-A9160", DirectCast(GetField(main, "_tagManager"), TagManager).ItemNumber)
+            Assert.Equal(" 77311-4413", DirectCast(GetField(main, "_tagManager"), TagManager).ItemNumber)
             Assert.Equal(3, main.ProgressBarControl1.Maximum)
             Assert.Equal("Printing 3 labels", main.lblPrintingLabels.Text)
             Assert.Equal("All Fields", main.btnPrintPause.Text)

@@ -10,7 +10,7 @@ Public Module TestSupport
 
     Public ReadOnly Work As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "cabinetrack-tests")).FullName
 
-    Public Const Items As String = "R1001-A" & vbTab & "89446-A9160" & vbTab & "12.5" & vbTab & "30" & vbTab & "L"
+    Public Const Items As String = "R1001-A" & vbTab & "77311-4413" & vbTab & "12.5" & vbTab & "30" & vbTab & "L"
 
     Public Function TempFile(Name As String, ParamArray Lines() As String) As String
         Dim filePath As String = Path.Combine(Work, Name)

@@ -4,10 +4,12 @@
 '   bits 95-88  Header        8 bits, always &HAC (no GS1 EPC header uses it); TryDecode rejects any other.
 '   bits 87-85  FilterValue   3 bits (0-7).
 '   bits 84-78  ProcessCode   7 bits (0-127).
-'   bits 77-20  ItemNumber   58 bits: up to 11 characters of 0-9, A-Z and '-' as a bijective base-37
-'                            number (the characters count 1 to 37 in that order, the first character is
-'                            the most significant), so every text of 0 to 11 characters has its own
-'                            value; the largest, 11 times '-', is below 2^58.
+'   bits 77-20  ItemNumber   58 bits: up to 11 characters of 0-9, A-Z, '-' and the space as a bijective
+'                            base-38 number (the characters count 1 to 38 in that order, the first
+'                            character is the most significant), so every text of 0 to 11 characters
+'                            has its own value; the largest, 11 spaces, is below 2^58. The space is
+'                            there because the program pads its item numbers on the left with spaces
+'                            to 11 characters: a padded number is encoded and read back unchanged.
 '   bits 19-4   SerialNumber 16 bits.
 '   bits  3-2   Shift         2 bits (0-3).
 '   bits  1-0   Station       only the low 2 bits of the station id (Station And 3).
@@ -35,7 +37,7 @@ Namespace RenleTro.CabineTRACK.AWC
         End Enum
 
         Private Const Header As Byte = &HAC
-        Private Const ItemAlphabet As String = "0123456789ABCDEFGHIJKLMNOPQRSTUVWXYZ-"
+        Private Const ItemAlphabet As String = "0123456789ABCDEFGHIJKLMNOPQRSTUVWXYZ- "
         Private Const ItemMaxLength As Integer = 11
 
         Public ReadOnly Property FilterValue As FilterValues
@@ -118,8 +120,8 @@ Namespace RenleTro.CabineTRACK.AWC
             Dim value As ULong = 0
             For Each c As Char In ItemNumber
                 Dim digit As Integer = ItemAlphabet.IndexOf(c)
-                If digit < 0 Then Throw New ArgumentException("The item number may hold only 0-9, A-Z and '-': """ & ItemNumber & """.", NameOf(ItemNumber))
-                value = value * 37UL + CULng(digit + 1)
+                If digit < 0 Then Throw New ArgumentException("The item number may hold only 0-9, A-Z, '-' and the space: """ & ItemNumber & """.", NameOf(ItemNumber))
+                value = value * 38UL + CULng(digit + 1)
             Next
             Return value
         End Function
@@ -131,8 +133,8 @@ Namespace RenleTro.CabineTRACK.AWC
             Dim text As New System.Text.StringBuilder()
             Do While Value > 0
                 If text.Length = ItemMaxLength Then Return Nothing
-                text.Insert(0, ItemAlphabet(CInt((Value - 1UL) Mod 37UL)))
-                Value = (Value - 1UL) \ 37UL
+                text.Insert(0, ItemAlphabet(CInt((Value - 1UL) Mod 38UL)))
+                Value = (Value - 1UL) \ 38UL
             Loop
             Return text.ToString()
         End Function

@@ -28,8 +28,8 @@ Public Class MXeControl
     Protected mTxPower_dBm As Double
 
     '  Kill tag parameters
-    Protected Const KILL_PASSWORD As UInteger = &H0UI
-    Protected Shared ReadOnly KILL_PASSWORD_ARRAY() As UInt16 = {&H0, &H0}
+    Protected Const KILL_PASSWORD As UInteger = &H12345678UI
+    Protected Shared ReadOnly KILL_PASSWORD_ARRAY() As UInt16 = {&H1234, &H5678}
     Protected mGen2StartingQ As Byte
     Protected mGen2Session As C1G2.Session
     Protected mGen2Target As C1G2.Target
@@ -884,7 +884,7 @@ Public Class MXeControl
 
             ' The filter covers 96 bits starting at bit &H20 (32, i.e. word 2), matched against
             ' the EPC words just read. Write and kill both go through this filter.
-            SelectData = New SelectFilter(SelectContents.MatchEpcDeSelect, False, False, &H20UI, CUShort(96), Tag.EpcArray)
+            SelectData = New SelectFilter(SelectContents.MatchEpcSelect, False, False, &H20UI, CUShort(96), Tag.EpcArray)
 
             ' The two words written to Reserved word 0 must form the same 32-bit value as
             ' KILL_PASSWORD, because the kill command then presents that value.

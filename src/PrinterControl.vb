@@ -158,6 +158,7 @@ Public Class PrinterControl
 
 		Me.mPortName = PortName
 		mBaudRate = BaudRate
+		Return True
 
 	End Function
 

@@ -90,7 +90,7 @@ Public Class ZebraComm
                 hexLine = hexLine.PadRight(24, " "c)
                 hexDump = hexDump & hexLine & " " & asciiDump & vbCrLf
 
-                If Not strFnameBase.EndsWith("\Zebra") Then strFnameBase = String.Concat(strFnameBase, "\Zebra")
+                If Not strFnameBase.EndsWith("\Zebra\") Then strFnameBase = String.Concat(strFnameBase, "\Zebra\")
 
                 If (Not System.IO.Directory.Exists(strFnameBase)) Then
                     System.IO.Directory.CreateDirectory(strFnameBase)

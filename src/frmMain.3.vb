@@ -186,13 +186,13 @@ Partial Public Class frmMain
         'Get info on the item to print
         Dim sirRSIItem As ItemRecord = Nothing
         Dim bFound As Boolean = TryGetItem(txtPrintRSIItemNumber.Text, sirRSIItem)
-        ' When the item is not found, no new run is created and any earlier run stays in
-        ' place.
-        If Not bFound Then Exit Sub
+        Dim nQuantity As Integer
+        ' When the item is not found or the quantity is not a whole number, no new run is
+        ' created and any earlier run stays in place.
+        If Not bFound OrElse Not Integer.TryParse(txtPrintQty.Text, nQuantity) Then Exit Sub
 
-        ' CInt throws when the quantity text is not numeric. Fractional width and length are
-        ' rounded half to even, so 2.5 becomes 2.
-        _printRun = New PrintRun(sirRSIItem.ELDENIAItemNumber, txtPrintSONumber.Text, CInt(sirRSIItem.Width), CInt(sirRSIItem.Length), sirRSIItem.CALVENEXItemNumber, CInt(txtPrintQty.Text))
+        ' Fractional width and length are rounded half to even, so 2.5 becomes 2.
+        _printRun = New PrintRun(sirRSIItem.ELDENIAItemNumber, txtPrintSONumber.Text, CInt(sirRSIItem.Width), CInt(sirRSIItem.Length), sirRSIItem.CALVENEXItemNumber, nQuantity)
 
         UpdatePrintingState()
         _tagManager.ItemNumber = _printRun.CALVENEXNumber

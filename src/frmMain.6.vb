@@ -117,9 +117,8 @@ Partial Public Class frmMain
 
     Private Shared Function GetAlignmentForOptions(ByVal theOptions As MessageBoxOptions) As ContentAlignment
 
-        ' This is a flag test, so the alignment changes only when DefaultDesktopOnly is among the
-        ' options.
-        If (theOptions And MessageBoxOptions.DefaultDesktopOnly) <> 0 Then
+        ' This is a flag test, so the alignment changes only when RightAlign is among the options.
+        If (theOptions And MessageBoxOptions.RightAlign) <> 0 Then
             Return ContentAlignment.MiddleRight
         Else
             Return ContentAlignment.MiddleLeft

@@ -89,15 +89,17 @@ Public Class MainWindowTests
             Assert.Equal(PrintingLevel.QuantityOnly, GetField(main, "_printingLevel"))
 
             ' OK and Cancel fill the two right-hand buttons.
-            CallPrivate(main, "SetMessageBox", "Check the label", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1, CType(0, MessageBoxOptions))
+            CallPrivate(main, "SetMessageBox", "Check the label", MessageBoxButtons.OKCancel, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1, MessageBoxOptions.RightAlign)
             Assert.True(main.pnlPrintStatusNotification.Visible)
             Assert.Equal("Check the label", main.lblPrintStatus.Text)
+            Assert.Equal(ContentAlignment.MiddleRight, main.lblPrintStatus.TextAlign)
             Assert.Equal(2, main.lblIcon.ImageIndex)
             Assert.False(main.btnPrintStatusOK.Visible)
             Assert.Equal({"OK", "Cancel"}, {main.btnPrintStatusCancel.Text, main.btnPrintStatusResume.Text})
 
             ' At the start level only OK or Cancel answers; Cancel hides the panel.
-            CallPrivate(main, "SetMessageBox", "Again?", MessageBoxButtons.RetryCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1, CType(0, MessageBoxOptions))
+            CallPrivate(main, "SetMessageBox", "Again?", MessageBoxButtons.RetryCancel, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
+            Assert.Equal(ContentAlignment.MiddleLeft, main.lblPrintStatus.TextAlign)
             SetField(main, "_printingLevel", PrintingLevel.Start)
             main.btnPrintStatusCancel.PerformClick()
             Assert.True(main.pnlPrintStatusNotification.Visible)

@@ -35,7 +35,7 @@ Public Class PrintRunTests
 
             main.txtPrintRSIItemNumber.Text = "R1001-A"
             main.txtPrintQty.Text = ""
-            Assert.Throws(Of InvalidCastException)(Sub() CallPrivate(main, "OnItemSelected", Nothing, EventArgs.Empty))
+            CallPrivate(main, "OnItemSelected", Nothing, EventArgs.Empty)
             Assert.Null(GetField(main, "_printRun"))
 
             ' A good run is set up and its tag made; sending its first label stops where ReportPrinterError replaces

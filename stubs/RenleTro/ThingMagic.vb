@@ -30,12 +30,13 @@ Namespace RenleTro.RFID.ThingMagic
     End Enum
 
     Public Enum SelectContents
+        MatchEpcSelect
         MatchEpcDeSelect
     End Enum
 
     ''' <summary>
     ''' Selects tags whose EPC memory, from bit BitPointer (the EPC itself starts at bit &amp;H20),
-    ''' matches the first BitLength bits of Mask.
+    ''' matches the first BitLength bits of Mask; MatchEpcDeSelect selects the tags that don't.
     ''' </summary>
     Public Class SelectFilter
         Public ReadOnly Contents As SelectContents
@@ -63,7 +64,7 @@ Namespace RenleTro.RFID.ThingMagic
                 Match = GetBit(Epc, Start + i) = GetBit(Mask, i)
             Next
 
-            Return Match Xor Invert
+            Return Match Xor Invert Xor Contents = SelectContents.MatchEpcDeSelect
         End Function
 
         Private Shared Function GetBit(Data As Byte(), Index As Integer) As Boolean
@@ -79,6 +80,7 @@ Namespace RenleTro.RFID.ThingMagic
 
     Public Module ReaderErrors
         Friend Const ERR_NO_TAGS_FOUND As UShort = &H400
+        Friend Const ERR_KILL_REFUSED As UShort = &H406
         Friend Const ERR_NOT_CONNECTED As UShort = &HFFFF
 
         Public Function Error2String(Code As UShort) As String
@@ -304,11 +306,20 @@ Namespace RenleTro.RFID.ThingMagic
         End Function
 
         ''' <summary>
-        ''' Kills the selected tags: their lines leave the field file.
+        ''' Kills the selected tags: their lines leave the field file. As Gen2 tags do, a tag takes
+        ''' the kill only with a non-zero password equal to the one in its Reserved words 0 and 1.
         ''' </summary>
         Public Function KillTag(KillPassword As UInteger, Filter As SelectFilter) As Boolean
             Dim Selected As List(Of C1G2.RFIDTag) = Nothing
             If Not SelectTags(Filter, Selected) Then Return False
+
+            If KillPassword = 0 OrElse Selected.Any(Function(Tag)
+                                                         Dim Words As UShort() = GetMemory(Tag.EPCString, C1G2.MemoryBank.Reserved)
+                                                         Return (CUInt(Words(0)) << 16 Or Words(1)) <> KillPassword
+                                                     End Function) Then
+                _LastReaderErrorCode = ERR_KILL_REFUSED
+                Return False
+            End If
 
             Dim Killed As New HashSet(Of String)(Selected.Select(Function(Tag) Tag.EPCString))
             System.IO.File.WriteAllLines(mPort, System.IO.File.ReadAllLines(mPort).Where(Function(Line) Not Killed.Contains(Line.Trim().ToUpperInvariant())).ToArray())

@@ -198,8 +198,8 @@ Partial Public Class frmMain
         Me.Name = "frmMain"
         Me.StartPosition = FormStartPosition.CenterScreen
 
-        AddHandler Me.Shown, AddressOf HandleFormLoad
-        AddHandler Me.tmrUpdateScanningIcon.Tick, AddressOf HandleFormLoad2
+        AddHandler Me.Shown, AddressOf HandleFormShown
+        AddHandler Me.tmrUpdateScanningIcon.Tick, AddressOf BlinkTabHeader
         AddHandler Me.Timer1.Tick, AddressOf HandleRunModeTick
         AddHandler Me.bgwRetrieveRFIDTable.DoWork, AddressOf OnWorkerDoWork
         AddHandler Me.bgwRetrieveRFIDTable.ProgressChanged, AddressOf OnWorkerProgressChanged
@@ -207,7 +207,7 @@ Partial Public Class frmMain
         AddHandler Me.btnMenu.Click, AddressOf OnMenuButtonClick
         AddHandler Me.mnuOptions.Click, AddressOf OnSettingsClicked
         AddHandler Me.mnuExit.Click, Sub() Close()
-        AddHandler Me.btnPrintStart.Click, AddressOf OnItemSelected
+        AddHandler Me.btnPrintStart.Click, AddressOf OnStartRunClick
         AddHandler Me.btnPrintPause.Click, AddressOf TogglePrintingLevel
         AddHandler Me.btnPrintStatusOK.Click, AddressOf OnPrintButtonClick
         AddHandler Me.btnPrintStatusCancel.Click, AddressOf OnPrintButtonClick

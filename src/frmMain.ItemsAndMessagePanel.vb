@@ -53,7 +53,7 @@ Partial Public Class frmMain
                                 partRec.GrainDirection = toLoad(4)
 
                                 ' Check to see if CALVENEX item is loaded.
-                                If IsNumeric(CleanLabelText(partRec.CALVENEXItemNumber)) Then
+                                If IsNumeric(NormalizeItemNumber(partRec.CALVENEXItemNumber)) Then
                                     ' Add the record to the collection.
                                     If Not _itemRecords.ContainsKey(partRec.ELDENIAItemNumber) Then
                                         ' On a duplicate ELDENIA item number the first row wins,
@@ -175,7 +175,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Hides the message panel.
     ''' </summary>
-    Private Sub UpdatePrintingState()
+    Private Sub HideMessagePanel()
         pnlPrintStatusNotification.Visible = False
     End Sub
 
@@ -183,7 +183,7 @@ Partial Public Class frmMain
     ''' Loads the current message into the message panel.
     ''' </summary>
     Protected Sub LoadPanel()
-        lblIcon.ImageIndex = MapIconToLogLevel(_messageIcon)
+        lblIcon.ImageIndex = GetIconImageIndex(_messageIcon)
         lblPrintStatus.Text = _lastMessage
         lblPrintStatus.TextAlign = GetAlignmentForOptions(_messageOptions)
         ConfigureButtons(_messageButtons, _messageDefaultButton)
@@ -199,35 +199,35 @@ Partial Public Class frmMain
         Select Case _printingLevel
 
             Case PrintingLevel.Printing
-                UpdatePrintingState()
+                HideMessagePanel()
                 ApplyPrintMode(False)
 
             Case PrintingLevel.Start
                 If result = Windows.Forms.DialogResult.Cancel Then
                     ApplyPrintMode(False)
-                    UpdatePrintingState()
+                    HideMessagePanel()
                 ElseIf result = Windows.Forms.DialogResult.OK Then
                     ' Set the program into "WriteOff" mode.
                     _printingLevel = PrintingLevel.WriteOff
                     grpOptions.Enabled = True
                     grpReview.Enabled = True
 
-                    ReportPrinterError()
-                    UpdatePrintingState()
+                    PrintNextLabel()
+                    HideMessagePanel()
                 End If
 
             Case PrintingLevel.WriteOff
                 If result = Windows.Forms.DialogResult.Cancel Then
                     ApplyPrintMode(False)
-                    UpdatePrintingState()
+                    HideMessagePanel()
                 ElseIf result = Windows.Forms.DialogResult.OK Then
                     ' Return the program to the start level.
                     _printingLevel = PrintingLevel.Start
                     grpOptions.Enabled = True
                     grpReview.Enabled = True
 
-                    ReportPrinterError()
-                    UpdatePrintingState()
+                    PrintNextLabel()
+                    HideMessagePanel()
                 End If
 
         End Select
@@ -249,7 +249,7 @@ Partial Public Class frmMain
         results = BuildDialogResults(_messageButtons)
         ' The raw values are 0, 256 and 512 for Button1 to Button3. The mapped value is compared
         ' with the 0-based position among shown buttons, so any other value focuses no button.
-        defaultIndex = MapStatusCode(CInt(_messageDefaultButton))
+        defaultIndex = GetDefaultButtonIndex(CInt(_messageDefaultButton))
         ' Buttons fill from the right. For example, OKCancel gives two results, so offset is 1 and
         ' btnPrintStatusCancel and btnPrintStatusResume are used while btnPrintStatusOK stays hidden. More than
         ' three results would give a negative offset.
@@ -269,7 +269,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Determines the image to display for a message icon.
     ''' </summary>
-    Private Shared Function MapIconToLogLevel(icon As MessageBoxIcon) As Integer
+    Private Shared Function GetIconImageIndex(icon As MessageBoxIcon) As Integer
         Dim imageIndex As Integer
 
         ' Asterisk, Hand, Stop and Exclamation share values with Information, Error and Warning,

@@ -32,9 +32,9 @@ Partial Public Class frmMain
         XtraTabControl1.SelectedTab = tbpValidationScan
     End Select
 
-    RefreshStatus()
+    RefreshReaderStatus()
     RefreshPrinterStatus()
-    RefreshTagStatus()
+    RefreshScannerStatus()
     ConnectScanners()
 
     Dim printerConfig As ZebraConfig = New ZebraConfig(App.Configuration.PrinterConfig, True)
@@ -44,7 +44,7 @@ Partial Public Class frmMain
     ' received.
     AddHandler _printerControl.ConnectionStatusChanged, AddressOf OnConnectionStatusChanged
     AddHandler _printerControl.LabelPrinted, AddressOf OnLabelPrinted
-    AddHandler _printerControl.PrintQueueEmpty, AddressOf OnPrinterNotImplemented
+    AddHandler _printerControl.PrintQueueEmpty, AddressOf OnPrintQueueEmpty
     AddHandler _printerControl.StatusChange, AddressOf OnPrinterStateChanged
     _printerControl.Start()
 
@@ -73,7 +73,7 @@ Partial Public Class frmMain
     lblResult.Text = "-"
     lblValidationResult.Text = "-"
 
-    _pendingItemNumbers = New List(Of String)
+    _countedEpcs = New List(Of String)
 
     ReaderControl = New MXeControl()
     AddHandler ReaderControl.ConnectionStatusChanged, AddressOf NotifyConnectionChanged
@@ -110,7 +110,7 @@ Partial Public Class frmMain
           _barcodeScanner = item
         Next
 
-        RefreshTagStatus()
+        RefreshScannerStatus()
       End If
     Catch ex As Exception
       ' Failures are logged at Debug level and the form keeps loading without scanners.
@@ -149,7 +149,7 @@ Partial Public Class frmMain
   ''' RSIItemCriteria, as a boxed Boolean. PadLeft pads with spaces and never truncates, so a
   ''' value already at or past the target length is left as is.
   ''' </summary>
-  Private Function CleanLabelText(ByRef value As String) As Object
+  Private Function NormalizeItemNumber(ByRef value As String) As Object
     If Regex.IsMatch(value, RSIItemCriteria) Then
       value = value.PadLeft(Settings.RSIItemMaxLength)
     ElseIf Regex.IsMatch(value, "^\d+$") Then

@@ -22,17 +22,17 @@ Partial Public Class frmMain
 
             If strBarcodeText.StartsWith(My.Resources.Log_CALVENEXItemPrefix) Then
 
-                'Get RSI item number & CALVENEX item number positions
-                Dim nRSIItemNum As Integer = strBarcodeText.IndexOf(My.Resources.Grammar_Dash)
+                'Get the positions of the first and last dash
+                Dim firstDash As Integer = strBarcodeText.IndexOf(My.Resources.Grammar_Dash)
                 ' When the text holds a single dash, both positions are the same, so the RSI
                 ' field gets the text before it and the CALVENEX field the text after it. For
                 ' text shaped P1-P2-P3, the RSI field gets P1 and the CALVENEX field gets P3,
                 ' and P2 is not used.
-                Dim nQuantity As Integer = strBarcodeText.LastIndexOf(My.Resources.Grammar_Dash)
+                Dim lastDash As Integer = strBarcodeText.LastIndexOf(My.Resources.Grammar_Dash)
 
                 ' IndexOf returns -1 only when there is no dash at all, and then LastIndexOf
                 ' is -1 too, so both checks reject the same input.
-                If nRSIItemNum = -1 OrElse nQuantity = -1 Then
+                If firstDash = -1 OrElse lastDash = -1 Then
                     Logger.Log(Logger.LogLevel.Error, My.Resources.Log_UnknownBarcode, New Object() {Barcode.ToString(), Barcode.BarcodeDataType, lblExpectedCALVENEXItemNumber.Text})
                     MessageBox.Show(String.Format(My.Resources.Error_CantParseItemNumberAndQuantity, strBarcodeText), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1, 0)
                     Exit Sub
@@ -40,12 +40,12 @@ Partial Public Class frmMain
 
                     Select Case _runMode
                         Case RunModes.TAG
-                            txtPrintRSIItemNumber.Text = strBarcodeText.Substring(0, nRSIItemNum)
-                            txtPrintSONumber.Text = strBarcodeText.Substring(nQuantity + 1)
+                            txtPrintRSIItemNumber.Text = strBarcodeText.Substring(0, firstDash)
+                            txtPrintSONumber.Text = strBarcodeText.Substring(lastDash + 1)
                         Case RunModes.ASSISTED
                             ' Assisted mode takes only the part before the first dash and
                             ' ignores the rest.
-                            cboRSINumber.Text = strBarcodeText.Substring(0, nRSIItemNum)
+                            cboRSINumber.Text = strBarcodeText.Substring(0, firstDash)
                     End Select
                 End If
             ElseIf strBarcodeText.StartsWith(My.Resources.Log_RSIItemPrefix) Then
@@ -162,7 +162,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub OnPrinterNotImplemented(ByVal priPrinter As PrinterControl)
+    Private Sub OnPrintQueueEmpty(ByVal priPrinter As PrinterControl)
         Throw New NotImplementedException()
     End Sub
 
@@ -170,7 +170,7 @@ Partial Public Class frmMain
         If InvokeRequired Then
             BeginInvoke(New PrinterControl.LabelPrintedDelegate(AddressOf OnLabelPrinted), New Object() {priPrinter, isLabelPrinted, strErrorMessage})
         Else
-            ProcessRfidScan(isLabelPrinted, strErrorMessage)
+            ProcessLabelReply(isLabelPrinted, strErrorMessage)
         End If
     End Sub
 
@@ -181,7 +181,7 @@ Partial Public Class frmMain
 
 #Region "EitherPrintEvent"
 
-    Private Sub OnItemSelected(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub OnStartRunClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
         'Get info on the item to print
         Dim sirRSIItem As ItemRecord = Nothing
@@ -194,7 +194,7 @@ Partial Public Class frmMain
         ' Fractional width and length are rounded half to even, so 2.5 becomes 2.
         _printRun = New PrintRun(sirRSIItem.ELDENIAItemNumber, txtPrintSONumber.Text, CInt(sirRSIItem.Width), CInt(sirRSIItem.Length), sirRSIItem.CALVENEXItemNumber, nQuantity)
 
-        UpdatePrintingState()
+        HideMessagePanel()
         _tagManager.ItemNumber = _printRun.CALVENEXNumber
 
         'Set the controls for the run
@@ -211,7 +211,7 @@ Partial Public Class frmMain
 
         ' Every new run starts at all fields, which matches the button text set above.
         _printingLevel = PrintingLevel.AllFields
-        ReportPrinterError()
+        PrintNextLabel()
 
     End Sub
 
@@ -226,8 +226,8 @@ Partial Public Class frmMain
                 btnPrintPause.Text = My.Resources.Button_QuantityOnly
             Case PrintingLevel.QuantityOnly
                 _printingLevel = PrintingLevel.AllFields
-                ' A printer error is reported only when switching back to all fields.
-                ReportPrinterError()
+                ' The next label is printed only when switching back to all fields.
+                PrintNextLabel()
                 btnPrintPause.Text = My.Resources.Button_AllFields
         End Select
     End Sub

@@ -17,7 +17,7 @@ Partial Public Class frmMain
 
 #Region "Settings"
 
-    Private Sub HandleFormLoad(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub HandleFormShown(ByVal sender As Object, ByVal e As EventArgs)
         ApplyPrintMode(ResourceNumberReader.ReadInt32(840) <> 0)
     End Sub
 
@@ -56,23 +56,24 @@ Partial Public Class frmMain
         lblPrinterStatus.BackColor = If(printerConnected, My.Resources.FriendlyMessageColor_Action_Good, My.Resources.FriendlyMessageColor_Action_Bad)
     End Sub
 
-    Private Sub RefreshTagStatus()
-        Dim readerConnected As Boolean = False
-        ' The reader counts as connected when the engine reports at least one device.
+    Private Sub RefreshScannerStatus()
+        Dim scannerConnected As Boolean = False
+        ' The scanner counts as connected when the engine reports at least one device.
         If Me._barcodeEngine IsNot Nothing Then
-            readerConnected = Me._barcodeEngine.DeviceCount > 0
+            scannerConnected = Me._barcodeEngine.DeviceCount > 0
         End If
-        Dim statusText As String = ResourceStringReader.ReadString(2542) & If(readerConnected, ResourceStringReader.ReadString(2527), ResourceStringReader.ReadString(2510))
+        Dim statusText As String = ResourceStringReader.ReadString(2542) & If(scannerConnected, ResourceStringReader.ReadString(2527), ResourceStringReader.ReadString(2510))
         lblBarcodeStatus.Text = statusText
-        lblBarcodeStatus.ForeColor = If(readerConnected, My.Resources.FriendlyMessageColor_Status_Good, My.Resources.FriendlyMessageColor_Status_Bad)
-        lblBarcodeStatus.BackColor = If(readerConnected, My.Resources.FriendlyMessageColor_Action_Good, My.Resources.FriendlyMessageColor_Action_Bad)
+        lblBarcodeStatus.ForeColor = If(scannerConnected, My.Resources.FriendlyMessageColor_Status_Good, My.Resources.FriendlyMessageColor_Status_Bad)
+        lblBarcodeStatus.BackColor = If(scannerConnected, My.Resources.FriendlyMessageColor_Action_Good, My.Resources.FriendlyMessageColor_Action_Bad)
     End Sub
 
     ''' <summary>
-    ''' Handles one tag-reader result. A successful read with data counts one printed label and
-    ''' moves the run on; an empty or failed read stops printing and warns the operator.
+    ''' Handles the printer's reply to one label. A successful print with data counts one printed
+    ''' label and moves the run on; an empty reply or a failed print stops printing and warns the
+    ''' operator.
     ''' </summary>
-    Private Sub ProcessRfidScan(ByVal success As Boolean, ByVal data As String)
+    Private Sub ProcessLabelReply(ByVal success As Boolean, ByVal data As String)
         If success And String.IsNullOrEmpty(data) = False Then
             ' Splits on two separators taken from the resource table. The reply is expected to
             ' hold either six or three fields.
@@ -110,7 +111,7 @@ Partial Public Class frmMain
                 ' For example, after three of ten the text reads 4 of 10.
                 Me.txtPrintStatus.Text = String.Format(ResourceStringReader.ReadString(2737), Me._printRun.PrintedQty + 1, Me._printRun.PrintQuantity)
                 If Me._printingLevel = ResourceNumberReader.ReadInt32(996) Then
-                    ReportPrinterError()
+                    PrintNextLabel()
                 End If
             Else
                 Me._printingLevel = CType(ResourceNumberReader.ReadInt32(1000), PrintingLevel)
@@ -118,7 +119,7 @@ Partial Public Class frmMain
                 SetMessageBox(ResourceStringReader.ReadString(2790), CType(ResourceNumberReader.ReadInt32(1004), MessageBoxButtons), CType(ResourceNumberReader.ReadInt32(1008), MessageBoxIcon), CType(ResourceNumberReader.ReadInt32(1012), MessageBoxDefaultButton), CType(ResourceNumberReader.ReadInt32(1016), MessageBoxOptions))
             End If
         Else
-            ' A failed or empty read sets the run buttons and the printing level from their
+            ' A failed print or an empty reply sets the run buttons and the printing level from their
             ' resource values.
             Me._printingLevel = CType(ResourceNumberReader.ReadInt32(1020), PrintingLevel)
             Me.txtRFIDStatus.ForeColor = My.Resources.FriendlyMessageColor_Action_Bad
@@ -128,18 +129,18 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub ReportPrinterError()
+    Private Sub PrintNextLabel()
         ' Needs a current tag and a printer control. Unlike the status refresh, there is no
         ' Nothing check here.
         Dim tagData As String = Me._tagManager.GetNextTag().ToString()
         tagData = tagData.Replace(ResourceStringReader.ReadString(2985), ResourceStringReader.ReadString(2996))
         tagData = tagData.Replace(ResourceStringReader.ReadString(3007), "")
-        Dim labelRtf As String = RTFLabel.BuildLabelFormatAsString(tagData, Me._printRun)
-        ' Both the tag text and the full RTF are logged before printing, so they are recorded even
+        Dim labelFormat As String = RTFLabel.BuildLabelFormatAsString(tagData, Me._printRun)
+        ' Both the tag text and the full label format are logged before printing, so they are recorded even
         ' if the print call throws.
         Logger.Log(CType(ResourceNumberReader.ReadInt32(1048), Logger.LogLevel), ResourceStringReader.ReadString(3010) & tagData)
-        Logger.Log(CType(ResourceNumberReader.ReadInt32(1056), Logger.LogLevel), ResourceStringReader.ReadString(3037) & labelRtf)
-        Me._printerControl.SendLabelFormat(labelRtf)
+        Logger.Log(CType(ResourceNumberReader.ReadInt32(1056), Logger.LogLevel), ResourceStringReader.ReadString(3037) & labelFormat)
+        Me._printerControl.SendLabelFormat(labelFormat)
     End Sub
 
     Private Sub OpenPrintLog()

@@ -49,11 +49,7 @@ Partial Public Class frmMain
     ''' always to stop a run.
     ''' </summary>
     Private Sub SwitchControls()
-        _startButton.Enabled = _isRunning OrElse (IsReadOnlyMode AndAlso _currentItemNumber IsNot Nothing)
-    End Sub
-
-    Private Sub GoToActive()
-        OnFormLoad(Me, EventArgs.Empty)
+        _startButton.Enabled = _isRunning OrElse (IsReaderConnected AndAlso _currentItemNumber IsNot Nothing)
     End Sub
 
     Private Sub ItemControlValidated(ByVal Ctrl As Control, ByVal IsValid As Boolean)

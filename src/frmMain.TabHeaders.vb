@@ -8,7 +8,7 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Export is enabled only while the tab at index 1 is selected. The header colour reset below
-    ''' clears the tab that HandleFormLoad2 highlights for the current filter count.
+    ''' clears the tab that BlinkTabHeader highlights for the current filter count.
     ''' </summary>
     Private Sub HandleTabPageChanged(sender As Object, e As DevExpress.XtraTab.TabPageChangedEventArgs)
         Me.btnExportTagAWCSettings.Enabled = (Me.tbctlMain.SelectedTabPageIndex = 1)
@@ -27,7 +27,7 @@ Partial Public Class frmMain
     ''' repeated calls make it blink. With no serial product filters the filters tab blinks,
     ''' otherwise the tag settings tab.
     ''' </summary>
-    Private Sub HandleFormLoad2(sender As Object, e As EventArgs)
+    Private Sub BlinkTabHeader(sender As Object, e As EventArgs)
         If (Me.bsSerialProductFilters.Count = 0) Then
             ' Only BackColor is checked to know the current state; BackColor2 is always set
             ' together with it.

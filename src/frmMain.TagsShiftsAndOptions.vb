@@ -82,8 +82,8 @@ Partial Public Class frmMain
 
             ' Each EPC adds to a counter only on its first read. Repeat reads of the same tag
             ' still update the labels and colour, but leave both counts unchanged.
-            If Not _pendingItemNumbers.Contains(tag.EPCString) Then
-                _pendingItemNumbers.Add(tag.EPCString)
+            If Not _countedEpcs.Contains(tag.EPCString) Then
+                _countedEpcs.Add(tag.EPCString)
                 increment = 1
             End If
 
@@ -93,9 +93,9 @@ Partial Public Class frmMain
                 lblTagData.Text = "Not a AWC Tag"
                 statusColor = Color.Red
 
-                ' A tag that is not AWC96 is counted in _columnOffset, the same as a tag with a
+                ' A tag that is not AWC96 is counted in _failCount, the same as a tag with a
                 ' different item number.
-                _columnOffset += increment
+                _failCount += increment
 
             Else
 
@@ -103,13 +103,13 @@ Partial Public Class frmMain
 
                 lblTagData.Text = awcTag.ItemNumber
 
-                ' A matching item number is counted in _mismatchCount, which is shown in
+                ' A matching item number is counted in _passCount, which is shown in
                 ' lblValidatePassCount.
                 If awcTag.ItemNumber = _currentItemNumber Then
-                    _mismatchCount += increment
+                    _passCount += increment
                     statusColor = Color.Green
                 Else
-                    _columnOffset += increment
+                    _failCount += increment
                     statusColor = Color.Red
                 End If
 
@@ -117,30 +117,30 @@ Partial Public Class frmMain
             End If
         End If
 
-        lblValidatePassCount.Text = _mismatchCount.ToString
-        lblValidateFailCount.Text = _columnOffset.ToString
+        lblValidatePassCount.Text = _passCount.ToString
+        lblValidateFailCount.Text = _failCount.ToString
 
         pnlObsInfo.BackColor = statusColor
 
 
     End Sub
 
-    Private Sub RefreshStatus()
+    Private Sub RefreshReaderStatus()
 
         ' Without a reader, the label shows "MXe Bypassed" in the active colours.
-        Dim xModeActive As Boolean = True
+        Dim readerActive As Boolean = True
         Dim statusText As String = "MXe Bypassed"
 
         If Not ReaderControl Is Nothing Then
 
-            xModeActive = IsReadOnlyMode
+            readerActive = IsReaderConnected
             statusText = ReaderControl.ComPort
 
         End If
 
         lblReaderStatus.Text = String.Format("MXe Mode: {0}", statusText)
-        lblReaderStatus.BackColor = If(xModeActive, Color.Black, SystemColors.Control)
-        lblReaderStatus.ForeColor = If(xModeActive, Color.Green, Color.Red)
+        lblReaderStatus.BackColor = If(readerActive, Color.Black, SystemColors.Control)
+        lblReaderStatus.ForeColor = If(readerActive, Color.Green, Color.Red)
 
     End Sub
 
@@ -154,12 +154,12 @@ Partial Public Class frmMain
 
     Private Sub OnSettingsClicked(sender As Object, e As EventArgs)
 
-        GoToActive()
+        ShowOptions(sender, e)
 
     End Sub
 
 
-    Private Sub OnFormLoad(sender As Object, e As EventArgs)
+    Private Sub ShowOptions(sender As Object, e As EventArgs)
 
         Dim cancelled As Boolean = False
         ' Returns True only when the transformed entry equals the stored value. A wrong password
@@ -174,24 +174,24 @@ Partial Public Class frmMain
             'Temp Values
 
             Dim oldAlarmThreshold = App.Configuration.VelocityAlarmThreshold
-            Dim oldPrinterPortName = App.Configuration.PrinterConfig
+            Dim oldPrinterConfig = App.Configuration.PrinterConfig
             Dim oldNumberOfAreas = App.Configuration.AwcDefaultNumberOfAreas
             Dim oldNumberOfRows = App.Configuration.AwcDefaultNumberOfRows
             Dim oldNumberOfColumns = App.Configuration.AwcDefaultNumberOfColumns
-            Dim oldShiftLength = App.Configuration.Shift1Start
-            Dim oldShiftTiming = App.Configuration.Shift2Start
-            Dim oldShiftChangeTimeoutLength = App.Configuration.Shift3Start
-            Dim oldStorageLocation = App.Configuration.SavedItemsPath
+            Dim oldShift1Start = App.Configuration.Shift1Start
+            Dim oldShift2Start = App.Configuration.Shift2Start
+            Dim oldShift3Start = App.Configuration.Shift3Start
+            Dim oldSavedItemsPath = App.Configuration.SavedItemsPath
 
 
             optionsForm.ShowDialog()
 
-            If App.Configuration.SavedItemsPath <> oldStorageLocation Then
+            If App.Configuration.SavedItemsPath <> oldSavedItemsPath Then
                 LoadItemsFromFile()
             End If
 
 
-            If App.Configuration.PrinterConfig <> oldPrinterPortName Then
+            If App.Configuration.PrinterConfig <> oldPrinterConfig Then
 
                 _printerControl.Stop(1000)
                 _printerControl.SetIPAddress(App.Configuration.PrinterConfig)
@@ -201,9 +201,9 @@ Partial Public Class frmMain
 
             ' Make our changes (if any)
 
-            If App.Configuration.Shift1Start <> oldShiftLength OrElse
-               App.Configuration.Shift2Start <> oldShiftTiming OrElse
-               App.Configuration.Shift3Start <> oldShiftChangeTimeoutLength Then
+            If App.Configuration.Shift1Start <> oldShift1Start OrElse
+               App.Configuration.Shift2Start <> oldShift2Start OrElse
+               App.Configuration.Shift3Start <> oldShift3Start Then
 
                 ' TagManager is built from the ShiftManager, so it is rebuilt after a new one is
                 ' created. The ElseIf below covers layout changes when shifts did not change.
@@ -231,7 +231,7 @@ Partial Public Class frmMain
 
                 ' The reader is dropped when it is not in read-only mode or its module number
                 ' differs. The block below then reconnects it with the configured number.
-                If Not IsReadOnlyMode OrElse ReaderControl.ComPort <> App.Configuration.RFIDReaderPort Then
+                If Not IsReaderConnected OrElse ReaderControl.ComPort <> App.Configuration.RFIDReaderPort Then
 
                     ReaderControl.Stop(1000)
 
@@ -259,13 +259,13 @@ Partial Public Class frmMain
                                          EncryptedValidPassword As String,
                                          Optional ByRef Cancelled As Boolean = False
                                          ) As Boolean
-        Dim ResultCancelled As Boolean = False
+        Dim isValid As Boolean = False
         Dim dlg As New frmEnterPassword
 
         Try
             If dlg.ShowDialog = System.Windows.Forms.DialogResult.OK Then
                 If Password.Get(dlg.GetPasswordValue) = EncryptedValidPassword Then
-                    ResultCancelled = True
+                    isValid = True
                 Else
                     MessageBox.Show("The password entered is not correct.", "Error Entering Password",
                                     MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
@@ -278,7 +278,7 @@ Partial Public Class frmMain
             If dlg IsNot Nothing Then dlg.Dispose()
         End Try
 
-        Return ResultCancelled
+        Return isValid
 
 
     End Function

@@ -59,7 +59,7 @@ Partial Public Class frmMain
     ''' Case expressions are checked in order and the first match wins. A code of 0 is matched
     ''' before the stored codes, and anything unmatched gets the last style.
     ''' </summary>
-    Private Shared Function MapStatusCode(ByVal theCode As Integer) As Integer
+    Private Shared Function GetDefaultButtonIndex(ByVal theCode As Integer) As Integer
         Dim theStyle As Integer
 
         Select Case theCode
@@ -128,7 +128,7 @@ Partial Public Class frmMain
     Private Sub HandleRunModeTick(ByVal sender As Object, ByVal e As EventArgs)
 
         ' Ticks are ignored unless a reader exists and reports itself connected.
-        If Me.IsReadOnlyMode Then
+        If Me.IsReaderConnected Then
             Select Case _runMode
                 Case RunModes.GatheringInfo
                     InitializeReader()
@@ -148,14 +148,14 @@ Partial Public Class frmMain
         ' This only acts while gathering info. Switching to Printing makes the next tick call
         ' StartRunMode instead.
         If RunModes.GatheringInfo = _runMode Then
-            _mismatchCount = 4
-            _columnOffset = 2
-            _pendingItemNumbers.Clear()
+            _passCount = 4
+            _failCount = 2
+            _countedEpcs.Clear()
 
             ' Next, set the controls.
-            Me.txtDepth.Text = _mismatchCount.ToString()
+            Me.txtDepth.Text = _passCount.ToString()
             ' The text boxes echo the values just set, so the screen matches the fields.
-            Me.txtLabels.Text = _columnOffset.ToString()
+            Me.txtLabels.Text = _failCount.ToString()
 
             ' Next, start printing.
             SetRunMode(RunModes.Printing)
@@ -249,7 +249,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private ReadOnly Property IsReadOnlyMode As Boolean
+    Private ReadOnly Property IsReaderConnected As Boolean
         Get
             ' A missing reader is treated as not connected, so callers need no separate null
             ' check.
@@ -265,11 +265,11 @@ Partial Public Class frmMain
         Try
             If Me.InvokeRequired Then
                 ' BeginInvoke posts this same handler to the UI thread with the state boxed in an
-                ' object array and returns at once, so RefreshStatus and SwitchControls run later,
+                ' object array and returns at once, so RefreshReaderStatus and SwitchControls run later,
                 ' on the UI thread.
                 Me.BeginInvoke(New MXeControl.ConnectionStatusChangedDelegate(AddressOf Me.NotifyConnectionChanged), New Object() {state})
             Else
-                Me.RefreshStatus()
+                Me.RefreshReaderStatus()
                 Me.SwitchControls()
             End If
         Catch ex As Exception

@@ -124,10 +124,9 @@ Partial Public Class frmMain
     ''' </summary>
     Private _currentItemNumber As String
 
-    Private _mismatchCount As Integer
-    Private _columnOffset As Integer
+    Private _passCount As Integer
 
-    Private _pendingItemNumbers As List(Of String)
+    Private _countedEpcs As List(Of String)
 
     Private _awcClient As AWC96
 
@@ -262,12 +261,12 @@ Partial Public Class frmMain
         Dim b As Integer = Singletons.ResourceNumberReader.ReadInt32(400)
         ' The bound is the read count minus one, so the array holds exactly that many slots;
         ' any slot not assigned below stays Nothing.
-        Dim k As ThreadManager() = New ThreadManager(Singletons.ResourceNumberReader.ReadInt32(404) - 1) {}
+        Dim controls As ThreadManager() = New ThreadManager(Singletons.ResourceNumberReader.ReadInt32(404) - 1) {}
         ' Both indexes must be distinct and within the array, or one control overwrites the
         ' other or an IndexOutOfRangeException ends the close.
-        k(Singletons.ResourceNumberReader.ReadInt32(408)) = _printerControl
-        k(Singletons.ResourceNumberReader.ReadInt32(412)) = ReaderControl
-        Singletons.SingletonHolder0083.Invoke(b, k)
+        controls(Singletons.ResourceNumberReader.ReadInt32(408)) = _printerControl
+        controls(Singletons.ResourceNumberReader.ReadInt32(412)) = ReaderControl
+        Singletons.SingletonHolder0083.Invoke(b, controls)
     End Sub
 
 End Class

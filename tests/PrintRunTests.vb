@@ -30,18 +30,18 @@ Public Class PrintRunTests
             main.txtPrintSONumber.Text = "4500123"
             main.txtPrintRSIItemNumber.Text = "R9999-Z"
             main.txtPrintQty.Text = "3"
-            CallPrivate(main, "OnItemSelected", Nothing, EventArgs.Empty)
+            CallPrivate(main, "OnStartRunClick", Nothing, EventArgs.Empty)
             Assert.Null(GetField(main, "_printRun"))
 
             main.txtPrintRSIItemNumber.Text = "R1001-A"
             main.txtPrintQty.Text = ""
-            CallPrivate(main, "OnItemSelected", Nothing, EventArgs.Empty)
+            CallPrivate(main, "OnStartRunClick", Nothing, EventArgs.Empty)
             Assert.Null(GetField(main, "_printRun"))
 
-            ' A good run is set up and its tag made; sending its first label stops where ReportPrinterError replaces
+            ' A good run is set up and its tag made; sending its first label stops where PrintNextLabel replaces
             ' text named by the hidden table (an empty search string).
             main.txtPrintQty.Text = "3"
-            Assert.Equal("oldValue", Assert.Throws(Of ArgumentException)(Sub() CallPrivate(main, "OnItemSelected", Nothing, EventArgs.Empty)).ParamName)
+            Assert.Equal("oldValue", Assert.Throws(Of ArgumentException)(Sub() CallPrivate(main, "OnStartRunClick", Nothing, EventArgs.Empty)).ParamName)
             Dim run = DirectCast(GetField(main, "_printRun"), PrintRun)
             Assert.Equal({"R1001-A", "4500123", " 77311-4413"}, {run.RSIPartNumber, run.SONumber, run.CALVENEXNumber})
             Assert.Equal(3, run.PrintQuantity)

@@ -687,7 +687,7 @@ Public Class MXeControl
 
         ' CompatibleRegion keeps NorthAmerica unless GetSupportedRegion overwrites it. The result
         ' of this query does not stop the sequence.
-        Dim ok As Boolean = mMercuryComm.GetSupportedRegion(CompatibleRegion)
+        mMercuryComm.GetSupportedRegion(CompatibleRegion)
 
         ' Each step runs only if all earlier steps succeeded. The first failure makes the whole
         ' verification fail.
@@ -743,7 +743,7 @@ Public Class MXeControl
         Dim TagsRemaining As Integer = 0
 
         Try
-            Success = mMercuryComm.CheckConnection
+            mMercuryComm.CheckConnection()
             Success = mMercuryComm.ReaderService(Timeout_ms, TagCount)
 
             If Success Then
@@ -784,7 +784,7 @@ Public Class MXeControl
         Dim TagsRemaining As Integer = 0
 
         Try
-            Success = mMercuryComm.CheckConnection
+            mMercuryComm.CheckConnection()
             ' The Reserved memory bank is read from word 0. Only tags that returned non-empty
             ' TagData are reported.
             Success = mMercuryComm.SingleGen2Read(AntennaSelection.SetAntenna, C1G2.MemoryBank.Reserved, 0, RetryCount, Timeout_ms, TagCount)
@@ -838,7 +838,7 @@ Public Class MXeControl
         Try
             KilledTag = Nothing
             ErrorMsg = Nothing
-            Dim ok As Boolean = mMercuryComm.CheckConnection
+            mMercuryComm.CheckConnection()
 
             If Not mMercuryComm.ReaderService(READ_RETRY_COUNT, TagCount) Then
                 ErrorMsg = "Manager Failed To Get Reader Service"
@@ -936,12 +936,11 @@ Public Class MXeControl
 
         ' This is a separate connection from the worker's. It is opened on the default settings of
         ' Connect(ComPort), closed again, and any exception is reported as False.
-        Dim mMercuryComm As New MercuryComm()
+        Dim Reader As New MercuryComm()
         Try
-            mMercuryComm.Connect(ComPort)
-            Result = mMercuryComm.IsConnected  ' returns true if connection succeeded, false otherwise
-            mMercuryComm.Disconnect()
-            mMercuryComm = Nothing
+            Reader.Connect(ComPort)
+            Result = Reader.IsConnected  ' returns true if connection succeeded, false otherwise
+            Reader.Disconnect()
         Catch Ex As System.Exception
             Result = False
         End Try

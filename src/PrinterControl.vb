@@ -13,7 +13,7 @@ Public Class PrinterControl
 
 #Region " Fields & Structures "
 
-	Private Const b9600 As Integer = 9600
+	Private Const DefaultBaudRate As Integer = 9600
 	Public Event ConnectionStatusChanged As ConnectionStatusChangedDelegate
 	Public Event PrintQueueEmpty As PrintQueueEmptyDelegate
 	Public Event LabelPrinted As LabelPrintedDelegate
@@ -25,15 +25,15 @@ Public Class PrinterControl
 	Public Delegate Sub StatusChangeDelegate(ByVal sender As PrinterControl, ByVal Status As PrinterControl.CtrlState)
 
 	''' <summary>
-	''' 250000 ms (&amp;H3D090), about 4 minutes 10 seconds, is the longest the thread waits on an
-	''' empty queue before starting another pass.
+	''' 250000 ms, about 4 minutes 10 seconds, is the longest the thread waits on an empty queue
+	''' before starting another pass.
 	''' </summary>
-	Private Const QueueEmptyTimeOut As Integer = &H3D090
+	Private Const QueueEmptyTimeOut As Integer = 250000
 	''' <summary>
-	''' Every pass first waits 60000 ms (&amp;HEA60) for the end signal. This also spaces out
-	''' reconnect attempts after a failed start.
+	''' Every pass first waits 60000 ms for the end signal. This also spaces out reconnect attempts
+	''' after a failed start.
 	''' </summary>
-	Private Const StatusUpdateTimeOut As Integer = &HEA60
+	Private Const StatusUpdateTimeOut As Integer = 60000
 
 	Private syncObj As Object = New Object
 
@@ -119,7 +119,7 @@ Public Class PrinterControl
 		End If
 
 		mConfig = Config
-		mEventQueue = New BlockingQueue(Of CtrlEvent)(&H34BC)
+		mEventQueue = New BlockingQueue(Of CtrlEvent)(13500)
 
 	End Sub
 
@@ -130,15 +130,12 @@ Public Class PrinterControl
 
 	End Property
 
-    ''' <summary>
-    ''' With no printer object yet, the 0 converts to False.
-    ''' </summary>
     Public ReadOnly Property IsConnected As Boolean
         Get
             If mPrinter IsNot Nothing Then
                 Return mPrinter.IsConnected
             Else
-                Return 0
+                Return False
             End If
         End Get
     End Property
@@ -168,8 +165,8 @@ Public Class PrinterControl
 
 
 	Public Function SetCommPort(ByVal PortName As String) As Boolean
-		' 9600 is the default baud rate when only a port name is given.
-		Return Me.SetCommPort(PortName, 9600, System.IO.Ports.Parity.Even, 7, System.IO.Ports.StopBits.One, System.IO.Ports.Handshake.None)
+		' DefaultBaudRate (9600) is used when only a port name is given.
+		Return Me.SetCommPort(PortName, DefaultBaudRate, System.IO.Ports.Parity.Even, 7, System.IO.Ports.StopBits.One, System.IO.Ports.Handshake.None)
 	End Function
 
 
@@ -233,10 +230,10 @@ Public Class PrinterControl
 		Dim ReadString As String = Nothing 'Input from buffer
 		' The order matters because WaitAny returns the index, so 0 is EndThread and 1 is the
 		' queue.
-		Dim boardWaitHandles() As WaitHandle = {Me.EndThread, Me.mEventQueue.WaitHandle}
+		Dim waitHandles() As WaitHandle = {Me.EndThread, Me.mEventQueue.WaitHandle}
 
-		Dim bEndThread As Boolean = Convert.ToBoolean(False)
-		Dim captureOutput As Integer = RenleTro.Win32.WaitConstants.WAIT_TIMEOUT
+		Dim bEndThread As Boolean = False
+		Dim waitResult As Integer = RenleTro.Win32.WaitConstants.WAIT_TIMEOUT
 
         Do
             Try
@@ -260,16 +257,16 @@ Public Class PrinterControl
                     Call Me.ProcessThreadEvent(Me.mEventQueue.Dequeue)
                 Loop
 
-                captureOutput = WaitHandle.WaitAny(boardWaitHandles, QueueEmptyTimeOut, True)
+                waitResult = WaitHandle.WaitAny(waitHandles, QueueEmptyTimeOut, True)
 
                 ' Looks like we've been idle for a while but have gotten a queue empty notification.
                 ' Lets make sure the printer is connected and initialized or what ever appropriate.
-                If (captureOutput = Win32.WaitConstants.WAIT_TIMEOUT) OrElse (captureOutput = Win32.WaitConstants.WAIT_ABANDONED) Then Continue Do
+                If (waitResult = Win32.WaitConstants.WAIT_TIMEOUT) OrElse (waitResult = Win32.WaitConstants.WAIT_ABANDONED) Then Continue Do
 
 
                 ' The queue handle signalled, so probe the printer. A failed probe closes it and
                 ' the next pass reconnects.
-                If (captureOutput = Win32.WaitConstants.WAIT_OBJECT_0 + 1) Then
+                If (waitResult = Win32.WaitConstants.WAIT_OBJECT_0 + 1) Then
                     If Not Me.GetPrinterStatus(mPrinter, ReadString, Nothing) Then
                         Call Me.SetState(CtrlState.Faulted)
                         Call Me.ClosePrinterControl()
@@ -418,7 +415,7 @@ Public Class PrinterControl
 
     Private Function InitPrinter(ByVal PrinterHead As String) As Boolean
 
-        Dim bSuccess As Boolean = CBool(False)
+        Dim bSuccess As Boolean = False
 
         Try
             bSuccess = Me.IsConnected
@@ -426,7 +423,7 @@ Public Class PrinterControl
             If bSuccess Then bSuccess = Me.mPrinter.InitializeLabel(PrinterHead)
         Catch e As Exception
             WriteToLog(LogLevel.Error, "Fault occurred in Printer Initialization routine. [{0}]", e.Message)
-            bSuccess = CBool(False)
+            bSuccess = False
         End Try
 
         Return bSuccess
@@ -447,9 +444,9 @@ Public Class PrinterControl
 
             ReplyValue = Me.mPrinter.SendLabel(1)
 
-            SendLabelFormat = CBool(True)
+            SendLabelFormat = True
         Else
-            SendLabelFormat = CBool(False)
+            SendLabelFormat = False
         End If
 
     End Function

@@ -157,7 +157,7 @@ Public Class ShiftManager
   ''' Runs on a thread-pool thread. The static flag makes a callback that starts while another is
   ''' still running return at once.
   ''' </summary>
-  Private Sub ShiftMgrTimerCallback(ByVal Source As Object, ByVal Event1 As ElapsedEventArgs)
+  Private Sub ShiftMgrTimerCallback(ByVal Source As Object, ByVal e As ElapsedEventArgs)
     Static sRunLockObj As Object = New Object()
     Static sRunLock As Boolean = False
     SyncLock sRunLockObj
@@ -170,15 +170,14 @@ Public Class ShiftManager
     Try
       CheckForShiftChange()
       ' Duration() turns a negative gap (next start already passed) into a positive interval.
-      Dim NextShiftCheckDelayRawTs As TimeSpan = mNextStartShiftDateTime - Date.Now
-      Dim CheckForShiftChangeDelayTicks As TimeSpan = NextShiftCheckDelayRawTs.Duration()
+      Dim Delay As TimeSpan = (mNextStartShiftDateTime - Date.Now).Duration()
       ' Within 10 s of the next start, wait the remaining time (at least 1 ms: a timer of 0 ms
       ' throws, and the check then never runs again). Within 10 minutes, poll
       ' every 10 s. Otherwise poll every 10 minutes.
-      If (CheckForShiftChangeDelayTicks.TotalMilliseconds <= 10000) Then
-        mShiftCheckTimer.Interval = Math.Max(1, CInt(CheckForShiftChangeDelayTicks.TotalMilliseconds))
+      If (Delay.TotalMilliseconds <= 10000) Then
+        mShiftCheckTimer.Interval = Math.Max(1, CInt(Delay.TotalMilliseconds))
       Else
-        If (CheckForShiftChangeDelayTicks.TotalMilliseconds <= 600000) Then
+        If (Delay.TotalMilliseconds <= 600000) Then
           mShiftCheckTimer.Interval = 10000
         Else
           mShiftCheckTimer.Interval = 600000

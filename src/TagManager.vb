@@ -66,27 +66,23 @@ Public Class TagManager
 	''' unless the shift changes first.
 	''' </summary>
 	Protected Function GetNextTagId(Advance As Boolean) As AWC96
-		Try
-			Dim curStartShiftDateTime As Date = mLastStartShiftDateTime
-			Dim curShiftNum As Integer = mLastShiftNum
-			Dim curSerialNumber As UShort = mLastSerialNumber
-			Dim newTag As AWC96 = Build(curStartShiftDateTime, curShiftNum, curSerialNumber)
-			' Fields and settings are saved together so a restart does not reissue a serial.
-			If Advance Then
-				If newTag IsNot Nothing Then
-					mLastStartShiftDateTime = curStartShiftDateTime
-					App.Configuration.LastStartShiftUpdate = mLastStartShiftDateTime
-					mLastShiftNum = curShiftNum
-					App.Configuration.LastShiftNum = mLastShiftNum
-					mLastSerialNumber = curSerialNumber
-					App.Configuration.LastTagSerialNumber = mLastSerialNumber
-					Dim unused As Boolean = App.Configuration.Save()
-				End If
+		Dim curStartShiftDateTime As Date = mLastStartShiftDateTime
+		Dim curShiftNum As Integer = mLastShiftNum
+		Dim curSerialNumber As UShort = mLastSerialNumber
+		Dim newTag As AWC96 = Build(curStartShiftDateTime, curShiftNum, curSerialNumber)
+		' Fields and settings are saved together so a restart does not reissue a serial.
+		If Advance Then
+			If newTag IsNot Nothing Then
+				mLastStartShiftDateTime = curStartShiftDateTime
+				App.Configuration.LastStartShiftUpdate = mLastStartShiftDateTime
+				mLastShiftNum = curShiftNum
+				App.Configuration.LastShiftNum = mLastShiftNum
+				mLastSerialNumber = curSerialNumber
+				App.Configuration.LastTagSerialNumber = mLastSerialNumber
+				App.Configuration.Save()
 			End If
-			Return newTag
-		Catch ex As Exception
-			Throw ex
-		End Try
+		End If
+		Return newTag
 	End Function
 
 	''' <summary>

@@ -31,7 +31,7 @@ Public Class ZebraComm
 
             ' Trims before adding, so the queue holds at most 5001 bytes with the oldest dropped
             ' first.
-            While RxHistory.Count > 5000
+            While RxHistory.Count > WRITE_FILE_BUFFER_SIZE
                 RxHistory.Dequeue()
             End While
             RxHistory.Enqueue(b)
@@ -44,7 +44,7 @@ Public Class ZebraComm
 
             RxHistory.CopyTo(localBuffer, 0)
 
-            Dim bSuccess As Boolean = System.Threading.ThreadPool.QueueUserWorkItem(AddressOf WriteThread, localBuffer)
+            System.Threading.ThreadPool.QueueUserWorkItem(AddressOf WriteThread, localBuffer)
         End Sub
 
 
@@ -77,7 +77,7 @@ Public Class ZebraComm
                     hexLine = hexLine & b.ToString("X2") & " "
                     ' Only printable ASCII, 32 to 126, is shown as itself; every other byte
                     ' becomes ".".
-                    If (32 > b) = False And (b > 126) = False Then
+                    If b >= 32 And b <= 126 Then
                         asciiDump = asciiDump & ChrW(b)
                     Else
                         asciiDump = asciiDump & "."
@@ -142,7 +142,7 @@ Public Class ZebraComm
     Private buildGetline As StringBuilder = Nothing
     Private _SerialNumber As String = Nothing
 
-    Private CellHostId As Queue(Of String)
+    Private _replies As Queue(Of String)
     Private _isConnected As Boolean
     Private RxHistory As RxHistoryLogger
 
@@ -151,7 +151,7 @@ Public Class ZebraComm
     Public Sub New()
         _isConnected = False
         RxHistory = New RxHistoryLogger()
-        CellHostId = New Queue(Of String)(100)
+        _replies = New Queue(Of String)(100)
     End Sub
 
 #End Region ' Construction and Destruction
@@ -197,10 +197,10 @@ Public Class ZebraComm
         AddHandler _Connector.DataRx, AddressOf Streammer_DataRx
 
         If Not Connector.IsOpen Then
-            Dim bConnected As Boolean = Connector.Open()
+            Connector.Open()
         End If
 
-        Dim bIsOpen As Boolean = UpdateHostStatus()
+        UpdateHostStatus()
     End Sub
     Public Function ConnectEthernet(ByVal IPAddress As String, Optional ByVal Port As Integer = TCP_PORT) As Boolean
         ' Detaches any earlier connector first so it no longer feeds replies into this instance.
@@ -242,7 +242,7 @@ Public Class ZebraComm
     Public Function GetHostId(ByRef HostId As String) As Boolean
         Dim success As Boolean = False
         HostId = Nothing
-        CellHostId.Clear()
+        _replies.Clear()
         If SendData("~HI") Then
             HostId = GetReply()
             ' A missing or empty reply counts as failure.
@@ -257,7 +257,7 @@ Public Class ZebraComm
         If _Connector Is Nothing OrElse Not _Connector.IsOpen Then Return False
         ' Frames left over from earlier traffic are cleared so they are not taken as the reply to
         ' this command.
-        CellHostId.Clear()
+        _replies.Clear()
         Dim HostStatus1 As String = Nothing
         Dim HostStatus2 As String = Nothing
         Dim HostStatus3 As String = Nothing
@@ -277,7 +277,7 @@ Public Class ZebraComm
         ' Not being connected throws. Any other error leaves the result as Nothing.
         If Not IsConnected Then Throw New InvalidOperationException("ZebraTCP not connected")
         Try
-            CellHostId.Clear()
+            _replies.Clear()
             SendData("~JG") 'get configuration data
             strConfig = GetReply()
 
@@ -292,7 +292,7 @@ Public Class ZebraComm
     ''' Sends a host command and passes back its first reply frame; False when none came.
     ''' </summary>
     Public Function SendCommand(ByVal Command As String, ByRef Reply As String) As Boolean
-        CellHostId.Clear()
+        _replies.Clear()
         Reply = Nothing
         If SendData(Command) Then Reply = GetReply()
         Return Reply IsNot Nothing
@@ -315,7 +315,7 @@ Public Class ZebraComm
     Public Function SendLabel(ByVal Count As Integer) As String
         Dim reply As String = Nothing
         For i As Integer = 1 To Count
-            CellHostId.Clear()
+            _replies.Clear()
             If Not SendData(_labelFormat) Then Return Nothing
             reply = GetReply(10000)
         Next
@@ -331,19 +331,19 @@ Public Class ZebraComm
     ''' after millisecondsTimeout, 2000 ms by default, and Nothing is then returned.
     ''' </summary>
     Public Function GetReply(Optional ByVal millisecondsTimeout As Integer = 2000) As String
-        Dim are As New AutoResetEvent(False)
-        Dim Timer As New System.Threading.Timer(New TimerCallback(AddressOf NotifyAreTimeout), are, millisecondsTimeout, Timeout.Infinite)
-        While CellHostId.Count = 0
-            If are.WaitOne(1, False) Then
+        Dim timedOut As New AutoResetEvent(False)
+        Dim Timer As New System.Threading.Timer(New TimerCallback(AddressOf SignalTimeout), timedOut, millisecondsTimeout, Timeout.Infinite)
+        While _replies.Count = 0
+            If timedOut.WaitOne(1, False) Then
                 Timer.Dispose()
                 Return Nothing
             End If
         End While
         Timer.Dispose()
-        Return CellHostId.Dequeue()
+        Return _replies.Dequeue()
     End Function
 
-    Private Sub NotifyAreTimeout(ByVal obj As Object)
+    Private Sub SignalTimeout(ByVal obj As Object)
         If TypeOf obj Is AutoResetEvent Then
             CType(obj, AutoResetEvent).Set()
         End If
@@ -394,12 +394,12 @@ Public Class ZebraComm
             Select Case b
                 Case 2
                     If buildRxline IsNot Nothing Then
-                        SendLine(buildRxline.ToString())
+                        QueueReply(buildRxline.ToString())
                     End If
                     buildRxline = New StringBuilder()
                 Case 3
                     If buildRxline IsNot Nothing Then
-                        SendLine(buildRxline.ToString())
+                        QueueReply(buildRxline.ToString())
                     End If
                     buildRxline = Nothing
                 ' Outside a frame, "}" or "~" ends the run of digits gathered so far and hands it
@@ -424,12 +424,12 @@ Public Class ZebraComm
         End While
     End Sub
 
-    Private Sub SendLine(ByVal line As String)
+    Private Sub QueueReply(ByVal line As String)
         ' The queue never holds more than 100 replies; the oldest is dropped to make room.
-        If CellHostId.Count >= 100 Then
-            Dim s As String = CellHostId.Dequeue()
+        If _replies.Count >= 100 Then
+            _replies.Dequeue()
         End If
-        CellHostId.Enqueue(line)
+        _replies.Enqueue(line)
     End Sub
 
     Private Sub AppendGetline(ByVal line As String)
@@ -445,7 +445,6 @@ Public Class ZebraComm
                 Logger.Log(Logger.LogLevel.DebugMessage, "CellHostId Getline ""{0}"" is too short", line.Trim())
                 Return
             End If
-            Dim nCompare As Integer = String.Compare(line.Substring(1, 1), "~", False)
         End If
     End Sub
 

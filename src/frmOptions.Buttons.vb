@@ -7,7 +7,7 @@ Imports Westwind.Utilities
 Partial Public Class frmOptions
     Inherits Form
 
-    Private Sub HandleSaveClick(sender As Object, e As EventArgs)
+    Private Sub HandleMenuButtonClick(sender As Object, e As EventArgs)
 
         Dim btn As Button = TryCast(sender, Button)
         StyleButtons(btn)
@@ -67,9 +67,9 @@ Partial Public Class frmOptions
             ' message.
             Dim reply As PingReply = New Ping().Send(host.Trim(), 1000)
             If reply.Status = IPStatus.Success Then
-                Dim result As DialogResult = MessageBox.Show("", "", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1, 0)
+                MessageBox.Show("", "", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1, 0)
             Else
-                Dim result As DialogResult = MessageBox.Show("" & reply.Status.ToString(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1, 0)
+                MessageBox.Show("" & reply.Status.ToString(), "", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1, 0)
             End If
         Catch ex As Exception
             MessageBox.Show(ex.Message, "", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, 0)
@@ -97,6 +97,5 @@ Partial Public Class frmOptions
         If ofd.ShowDialog() = DialogResult.OK Then
             fileLocationTextBox.Text = ofd.FileName
         End If
-        ofd = Nothing
     End Sub
 End Class

@@ -405,9 +405,9 @@ Partial Class frmOptions
         ' Handlers, attached once every control exists.
         AddHandler Me.btnOK2.Click, AddressOf ConfirmOk
         AddHandler Me.btnCancel2.Click, AddressOf CancelButtonClick
-        AddHandler Me.btnSetNewPassword3.Click, AddressOf ValidateAndSave
+        AddHandler Me.btnSetNewPassword3.Click, AddressOf ChangePassword
         For Each b As System.Windows.Forms.Button In menu
-            AddHandler b.Click, AddressOf HandleSaveClick
+            AddHandler b.Click, AddressOf HandleMenuButtonClick
         Next
         AddHandler Me.btnUpActivityTimeout2.Click, AddressOf HandleIncreaseClick
         AddHandler Me.btnDownActivityTimeout2.Click, AddressOf HandleDecreaseClick

@@ -19,7 +19,7 @@ Partial Public Class frmOptions
         MyBase.OnLoad(e)
 
         For Each c As Control In tlpMenu2.Controls
-            c.Visible = (_printFlag = False)
+            c.Visible = (_viewOnly = False)
         Next
 
         _activeTabPage = Nothing
@@ -52,7 +52,7 @@ Partial Public Class frmOptions
         AddHandler _formValidator.MovingFocusToControl, AddressOf mValidator_MovingFocusToControl
         LoadSettings()
     End Sub
-    Private Sub ValidateAndSave(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ChangePassword(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' The current password is trimmed and hashed before comparing; the new entries must match
         ' exactly before being trimmed, hashed and saved.
         If Password.Get(txtCurrentPassword2.Text.Trim()) = App.Configuration.SettingsPassword Then

@@ -13,7 +13,7 @@ Partial Public Class frmOptions
     ''' </summary>
     Private Function ValidateForm() As Boolean
         If Not IsNumeric(txtRFIDPower2.Text) Then
-            Dim Result = MessageBox.Show("Please fix all data entry mistakes and resubmit", "Options", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
+            MessageBox.Show("Please fix all data entry mistakes and resubmit", "Options", MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
             StyleButtons(btnRG9502)
             txtRFIDPower2.SelectAll()
             txtRFIDPower2.Focus()
@@ -23,19 +23,19 @@ Partial Public Class frmOptions
             ' and Shift2 06:00 stops here.
             Dim ts As TimeSpan = shift1StartPicker.Value.TimeOfDay
             If ts.CompareTo(shift2StartPicker.Value.TimeOfDay) >= 0 Then
-                Dim Result = MessageBox.Show("Inactivity Automatic Admin Lock Timeout is set to a large value.  We recommend 2 minutes or less.  Do you wish to continue?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
+                MessageBox.Show("Inactivity Automatic Admin Lock Timeout is set to a large value.  We recommend 2 minutes or less.  Do you wish to continue?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
                 StyleButtons(shiftsButton)
                 shift2StartPicker.Focus()
                 Return True
             Else
                 ts = shift2StartPicker.Value.TimeOfDay
                 If ts.CompareTo(shift3StartPicker.Value.TimeOfDay) >= 0 Then
-                    Dim Result = MessageBox.Show("Inactivity Automatic Logout Timeout is set to a large value.  We recommend 1 minute or less.  Do you wish to continue?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
+                    MessageBox.Show("Inactivity Automatic Logout Timeout is set to a large value.  We recommend 1 minute or less.  Do you wish to continue?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
                     StyleButtons(shiftsButton)
                     shift3StartPicker.Focus()
                     Return True
                 ElseIf Not _formValidator.IsValid(txtFromAddress2) Then
-                    Dim Result = MessageBox.Show("Shared inventory folder should be set to a valid path.  Path information can also contain computer names and shared folder names.  (E.g.: \\MyPC\MySharedFolder or \\192.168.0.10\MySharedFolder)" & vbCr & vbCr & "Do you wish to proceed anyways?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
+                    MessageBox.Show("Shared inventory folder should be set to a valid path.  Path information can also contain computer names and shared folder names.  (E.g.: \\MyPC\MySharedFolder or \\192.168.0.10\MySharedFolder)" & vbCr & vbCr & "Do you wish to proceed anyways?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
                     ' The page is selected first, because a control on a hidden tab page cannot
                     ' take focus.
                     tbcPanels2.SelectedTab = tbcPanels2.TabPages("tabEmailNotification")
@@ -47,12 +47,12 @@ Partial Public Class frmOptions
                     txtToAddress2.Select()
                     Return True
                 ElseIf Not _formValidator.IsValid(txtSQLConnectionString2) Then
-                    Dim Result = MessageBox.Show("Inventory Acquisition Log output folder should be set to a valid path.  Path information can also contain computer names and shared folder names.  (E.g.: \\MyPC\MySharedFolder or \\192.168.0.10\MySharedFolder)" & vbCr & vbCr & "Do you wish to proceed anyways?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
+                    MessageBox.Show("Inventory Acquisition Log output folder should be set to a valid path.  Path information can also contain computer names and shared folder names.  (E.g.: \\MyPC\MySharedFolder or \\192.168.0.10\MySharedFolder)" & vbCr & vbCr & "Do you wish to proceed anyways?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
                     tbcPanels2.SelectedTab = tbcPanels2.TabPages("tabDatabase")
                     txtSQLConnectionString2.Select()
                     Return True
                 ElseIf Not _formValidator.IsValid(txtSMTPServerName2) Then
-                    Dim Result = MessageBox.Show("Re-Verify Log output folder output folder should be set to a valid path.  Path information can also contain computer names and shared folder names.  (E.g.: \\MyPC\MySharedFolder or \\192.168.0.10\MySharedFolder)" & vbCr & vbCr & "Do you wish to proceed anyways?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
+                    MessageBox.Show("Re-Verify Log output folder output folder should be set to a valid path.  Path information can also contain computer names and shared folder names.  (E.g.: \\MyPC\MySharedFolder or \\192.168.0.10\MySharedFolder)" & vbCr & vbCr & "Do you wish to proceed anyways?", "Options", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2, MessageBoxOptions.DefaultDesktopOnly)
                     tbcPanels2.SelectedTab = tbcPanels2.TabPages("tabEmailNotification")
                     txtSMTPServerName2.Select()
                     Return True
@@ -90,19 +90,19 @@ Partial Public Class frmOptions
         App.Configuration.Save()
     End Sub
 
-    Private Sub ActivateButtonTab(ByVal tab As Button)
+    Private Sub ActivateButtonTab(ByVal button As Button)
 
-        If tab Is Nothing Then Exit Sub
+        If button Is Nothing Then Exit Sub
 
         ' Buttons map to pages by swapping a three-letter prefix: btnDatabase maps to tabDatabase.
         ' A name shorter than three characters throws.
-        Dim p = TryCast(FindControl(Me.tbcPanels2, "tab" & tab.Name.Substring(3)), TabPage)
+        Dim p = TryCast(FindControl(Me.tbcPanels2, "tab" & button.Name.Substring(3)), TabPage)
 
-        ActivateTab(p, tab)
+        ActivateTab(p, button)
 
     End Sub
 
-    Private Sub ActivateTab(ByVal page As TabPage, ByVal tab As Button)
+    Private Sub ActivateTab(ByVal page As TabPage, ByVal button As Button)
         If page Is Nothing Then Exit Sub
 
         ' Reselecting the current page does nothing. On the first call _activeTabPage is Nothing,
@@ -110,13 +110,13 @@ Partial Public Class frmOptions
         If Not page.Equals(_activeTabPage) Then
             tbcPanels2.SelectedTab = page
             _activeTabPage = page
-            If tab Is Nothing Then
+            If button Is Nothing Then
                 ' With only a page given, the menu button is found through the reverse name
                 ' mapping.
-                tab = FindButton(Me.tlpMenu2, GetTabKey(page))
+                button = FindButton(Me.tlpMenu2, GetTabKey(page))
             End If
-            If Not tab Is Nothing Then
-                lblOptionName2.Text = tab.Text & " "
+            If Not button Is Nothing Then
+                lblOptionName2.Text = button.Text & " "
             Else
                 lblOptionName2.Text = ""
             End If

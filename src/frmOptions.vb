@@ -121,7 +121,7 @@ Partial Public Class frmOptions
     ''' recorded yet.
     ''' </summary>
     Private _activeTabPage As System.Windows.Forms.TabPage = Nothing
-    Private _printFlag As Boolean
+    Private _viewOnly As Boolean
     Private _formValidator As FormValidator
     ''' <summary>
     ''' This is Protected rather than Private, so forms derived from this one can reach it. Renaming
@@ -137,7 +137,7 @@ Partial Public Class frmOptions
         Me.InitializeComponent()
         ' The ViewOnly argument is kept in this field. It is set after InitializeComponent, so
         ' designer-generated code never sees it.
-        _printFlag = ViewOnly
+        _viewOnly = ViewOnly
     End Sub
 
     'Form overrides dispose to clean up the component list.

@@ -43,10 +43,10 @@ Partial Public Class frmMain
     ''' all uppercase: "AB12-C3" and "A-B-C" match, "AB12" and "ab-12" do not.
     ''' </summary>
     Private Const ItemNumberPattern As String = "^([0-9A-Z]+-*[0-9A-Z]*-[0-9A-Z]+)$"
+    Private Const RSIItemCriteria As String = ItemNumberPattern
     ''' <summary>
     ''' Six or more digits with no upper limit, so "123456" and a 20-digit code both match.
     ''' </summary>
-    Private Const RSIItemCriteria As String = ItemNumberPattern
     Private Const NumericCodePattern As String = "^[0-9]{6,}$"
     ''' <summary>
     ''' An uppercase prefix that may hold hyphens, then one or more Z, digits, a literal "W#"

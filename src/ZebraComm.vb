@@ -193,8 +193,8 @@ Public Class ZebraComm
 
         ' Handlers are attached before opening, because the status query below needs DataRx to
         ' deliver the reply.
-        AddHandler _Connector.ConnectionStatusChanged, AddressOf NetworkPort_ConnectionStatusChanged
-        AddHandler _Connector.DataRx, AddressOf Streammer_DataRx
+        AddHandler _Connector.ConnectionStatusChanged, AddressOf Connector_ConnectionStatusChanged
+        AddHandler _Connector.DataRx, AddressOf Connector_DataRx
 
         If Not Connector.IsOpen Then
             Connector.Open()
@@ -228,8 +228,8 @@ Public Class ZebraComm
     ''' </summary>
     Public Sub Disconnect()
         If _Connector IsNot Nothing Then
-            RemoveHandler _Connector.ConnectionStatusChanged, AddressOf NetworkPort_ConnectionStatusChanged
-            RemoveHandler _Connector.DataRx, AddressOf Streammer_DataRx
+            RemoveHandler _Connector.ConnectionStatusChanged, AddressOf Connector_ConnectionStatusChanged
+            RemoveHandler _Connector.DataRx, AddressOf Connector_DataRx
 
             _Connector.Close()
         End If
@@ -354,7 +354,7 @@ Public Class ZebraComm
     ''' <summary>
     ''' Only a loss of connection is logged and passed on to ConnectionStatusChanged listeners.
     ''' </summary>
-    Private Sub NetworkPort_ConnectionStatusChanged(ByVal sender As RenleTro.Communications.ByteStreamIO, ByVal IsConnected As Boolean)
+    Private Sub Connector_ConnectionStatusChanged(ByVal sender As RenleTro.Communications.ByteStreamIO, ByVal IsConnected As Boolean)
         If Not IsConnected Then
             If TypeOf sender Is SerialConnection Then
                 Logger.Log(RenleTro.Logger.LogLevel.InfoMessage, "Zebra {0} IsOpen = {1}",
@@ -369,7 +369,7 @@ Public Class ZebraComm
             RaiseEvent ConnectionStatusChanged(Me, IsConnected)
         End If
     End Sub
-    Private Sub Streammer_DataRx(ByVal sender As RenleTro.Communications.ByteStreamIO,
+    Private Sub Connector_DataRx(ByVal sender As RenleTro.Communications.ByteStreamIO,
                                  ByVal Data() As Byte, ByVal Size As Integer)
         ' Errors while parsing received data are logged and not passed back to whoever raised
         ' DataRx.

@@ -57,26 +57,26 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Case expressions are checked in order and the first match wins. A code of 0 is matched
-    ''' before the stored codes, and anything unmatched gets the last style.
+    ''' before the stored codes, and anything unmatched gets the last index.
     ''' </summary>
     Private Shared Function GetDefaultButtonIndex(ByVal theCode As Integer) As Integer
-        Dim theStyle As Integer
+        Dim theIndex As Integer
 
         Select Case theCode
             Case 0
-                theStyle = ResourceNumberReader.ReadInt32(1440)
+                theIndex = ResourceNumberReader.ReadInt32(1440)
 
             Case ResourceNumberReader.ReadInt32(1432)
-                theStyle = ResourceNumberReader.ReadInt32(1444)
+                theIndex = ResourceNumberReader.ReadInt32(1444)
 
             Case ResourceNumberReader.ReadInt32(1436)
-                theStyle = ResourceNumberReader.ReadInt32(1448)
+                theIndex = ResourceNumberReader.ReadInt32(1448)
 
             Case Else
-                theStyle = ResourceNumberReader.ReadInt32(1452)
+                theIndex = ResourceNumberReader.ReadInt32(1452)
 
         End Select
-        Return theStyle
+        Return theIndex
     End Function
 
     Private Shared Function GetDialogResultText(ByVal theResult As DialogResult) As String
@@ -131,10 +131,10 @@ Partial Public Class frmMain
         If Me.IsReaderConnected Then
             Select Case _runMode
                 Case RunModes.GatheringInfo
-                    InitializeReader()
+                    PrepareValidationRun()
 
                 Case RunModes.Printing
-                    StartRunMode()
+                    StartReading()
 
                 Case Else
 
@@ -143,10 +143,10 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub InitializeReader()
+    Private Sub PrepareValidationRun()
 
         ' This only acts while gathering info. Switching to Printing makes the next tick call
-        ' StartRunMode instead.
+        ' StartReading instead.
         If RunModes.GatheringInfo = _runMode Then
             _passCount = 4
             _failCount = 2
@@ -171,7 +171,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub StartRunMode()
+    Private Sub StartReading()
 
         If RunModes.Printing = _runMode Then
             ' We are ready to print.
